@@ -52,7 +52,7 @@ Partial Public Class DbLang
       L_Files = Directory.GetFiles(D_Lang)
       For Each Ls_File In L_Files
         If Regex.Match(Ls_File, "\.dat$").Success Then
-          Ls_IsoName = Regex.Replace(Ls_File, ".*?\\(.+)\.dat$", "$1")
+          Ls_IsoName = Regex.Replace(Ls_File, ".*?[\\/](.+)\.dat$", "$1")
           Me.OCB_Select.Items.Add(Ls_IsoName)
         End If
       Next

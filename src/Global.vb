@@ -124,7 +124,7 @@ Public Class [Global]
   '/// GLOBAL LOG
   '//////////////////////////////////////////////////////////////
 
-  Public Shared OL_Log As New LocLog( D_Log + "\" + F_Log )
+  Public Shared OL_Log As New LocLog( D_Log + "/" + F_Log )
 
 
   '//////////////////////////////////////////////////////////////
@@ -145,9 +145,9 @@ Public Class [Global]
   ''' this line, as D_Log and F_Log must above OL_Log; moved below, they would still be Nothing when
   ''' the path is built.
   ''' </summary>
-  Public Shared OL_Audit As New LocAudit( D_Conf + "\" + F_Audit )
+  Public Shared OL_Audit As New LocAudit( D_Conf + "/" + F_Audit )
   
-  Public Shared OL_History As New LocHistory( D_Conf + "\" + F_History )
+  Public Shared OL_History As New LocHistory( D_Conf + "/" + F_History )
 
   Public Shared OL_Crypt As New LocCrypt
 
@@ -159,35 +159,35 @@ Public Class [Global]
 
   Public Shared Function GetConfigFile() As String
 
-    Return ( D_Conf + "\" + F_Config )
+    Return ( D_Conf + "/" + F_Config )
 
   End Function 'GetConfigFile
 
 
   Public Shared Function GetAccountFile() As String
 
-    Return ( D_Conf + "\" + F_Account )
+    Return ( D_Conf + "/" + F_Account )
 
   End Function 'GetAccount File
 
 
   Public Shared Function GetAuditFile() As String
 
-    Return ( D_Conf + "\" + F_Audit )
+    Return ( D_Conf + "/" + F_Audit )
 
   End Function 'GetAuditFile
 
 
   Public Shared Function GetHistoryFile() As String
 
-    Return ( D_Conf + "\" + F_History )
+    Return ( D_Conf + "/" + F_History )
 
   End Function 'GetHistoryFile
 
 
   Public Shared Function GetTldFile() As String
 
-    Return ( D_Conf + "\" + F_Tld )
+    Return ( D_Conf + "/" + F_Tld )
 
   End Function 'GetTldFile
 
@@ -198,7 +198,7 @@ Public Class [Global]
 
   Public Shared Function GetLangFile() As String
 
-    Return ( D_Lang + "\" + F_Lang )
+    Return ( D_Lang + "/" + F_Lang )
 
   End Function 'GetLangFile
 
@@ -209,7 +209,7 @@ Public Class [Global]
 
   Public Shared Function GetLogFile() As String
 
-    Return ( D_Log + "\" + F_Log )
+    Return ( D_Log + "/" + F_Log )
 
   End Function 'GetLogFile
 
@@ -220,7 +220,7 @@ Public Class [Global]
 
   Public Shared Function GetAuditRequestFile() As String
 
-    Return ( D_Tmp + "\" + F_AuditRequest )
+    Return ( D_Tmp + "/" + F_AuditRequest )
 
   End Function 'GetAuditRequestFile
 
@@ -231,14 +231,14 @@ Public Class [Global]
 
   Public Shared Function GetEngineListFile() As String
 
-    Return ( D_Data + "\" + F_EngineList )
+    Return ( D_Data + "/" + F_EngineList )
 
   End Function 'GetEngineListFile
 
 
   Public Shared Function GetEngineFile(ByVal is_EngineName As String) As String
 
-    Return ( D_Data + "\" + is_EngineName + ".dat" )
+    Return ( D_Data + "/" + is_EngineName + ".dat" )
 
   End Function 'GetEngineFile
 
@@ -263,7 +263,7 @@ Public Class [Global]
   Public Shared Function GetEngineUrl(ByVal is_EngineName As String) As String
 
     ' The name is lowercased in the address but not in GetEngineFile. For the same name
-    ' "FR.Google", the download is "fr.google.dat" while the stored file is "data\FR.Google.dat".
+    ' "FR.Google", the download is "fr.google.dat" while the stored file is "data/FR.Google.dat".
     Return ( s_UrlBase + s_UrlData + is_EngineName.ToLower + ".dat" )
 
   End Function 'GetEngineUrl
@@ -732,8 +732,8 @@ Public Class [Global]
       MbError( OL_None, "LangHashBuild", GetLangFile(), OL_Error, OL_Log )
     Else
       ' The whole content of lang.conf becomes part of the file name, untrimmed. "english" gives
-      ' "lang\english.dat", while a trailing line break would end up inside the name.
-      is_Lang = D_Lang + "\" + is_LangFile + ".dat"
+      ' "lang/english.dat", while a trailing line break would end up inside the name.
+      is_Lang = D_Lang + "/" + is_LangFile + ".dat"
 
       '// get lang data from file
 

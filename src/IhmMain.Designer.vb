@@ -82,7 +82,7 @@ Partial Class IhmMain
     'OPB_LogoSoft
     '
     Me.OPB_LogoSoft.Name = "OPB_LogoSoft"
-    Me.OPB_LogoSoft.BackgroundImage = System.Drawing.Image.FromFile("img\logo_Soft.gif")
+    Me.OPB_LogoSoft.BackgroundImage = System.Drawing.Image.FromFile("img/logo_Soft.gif")
     Me.OPB_LogoSoft.Location = New System.Drawing.Point(0, i_LgAnchorTop)
     Me.OPB_LogoSoft.Size = New System.Drawing.Size(i_LgWidth, i_LgHeight)
     '
@@ -218,7 +218,7 @@ Partial Class IhmMain
     Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
     Me.BackColor = System.Drawing.Color.FromArgb(CType(CType(55, Byte), Integer), CType(CType(120, Byte), Integer), CType(CType(204, Byte), Integer))
     Me.ClientSize = New System.Drawing.Size(i_FormWidth, i_FormHeight)
-    Me.Icon = New System.Drawing.Icon("img\icon_16x16.ico")
+    Me.Icon = New System.Drawing.Icon("img/icon_16x16.ico")
     '
     'AdControls
     '

@@ -618,7 +618,7 @@ lb_Error:
     OBt_Audit.Enabled = False
     ' Paths are relative to the working directory, and a new Image is loaded from the file on
     ' each call.
-    OPB_Audit.BackgroundImage = System.Drawing.Image.FromFile("img\bt_audit.gif")
+    OPB_Audit.BackgroundImage = System.Drawing.Image.FromFile("img/bt_audit.gif")
     OPB_Audit.Visible = True
     OPB_Audit.Enabled = True
   End Sub
@@ -632,7 +632,7 @@ lb_Error:
       ' click needs this swap first.
       OPB_Audit.Visible = False
       OPB_Audit.Enabled = False
-      OBt_Audit.BackgroundImage = System.Drawing.Image.FromFile("img\bt_audit_over.gif")
+      OBt_Audit.BackgroundImage = System.Drawing.Image.FromFile("img/bt_audit_over.gif")
       OBt_Audit.Visible = True
       OBt_Audit.Enabled = True
     End If
@@ -645,7 +645,7 @@ lb_Error:
     ' so a disabled pair never swaps.
     OBt_Audit.Visible = False
     OBt_Audit.Enabled = False
-    OPB_Audit.BackgroundImage = System.Drawing.Image.FromFile("img\bt_audit_off.gif")
+    OPB_Audit.BackgroundImage = System.Drawing.Image.FromFile("img/bt_audit_off.gif")
     OPB_Audit.Visible = True
     OPB_Audit.Enabled = False
   End Sub
@@ -696,7 +696,7 @@ lb_Error:
       '
       ' global control
       '
-    ElseIf Not Control() Then
+    ElseIf Not [Global].Control() Then
       MbError(OL_None, "Control", Nothing, OL_Error, OL_Log)
 
       ' login key object control 
@@ -770,7 +770,7 @@ lb_Error:
     OBt_Start.Visible = False
     ' Start sets Image, not BackgroundImage as the other buttons do. All three Start states must
     ' use the same property, or the old image stays shown.
-    OPB_Start.Image = System.Drawing.Image.FromFile("img\bt_start.gif")
+    OPB_Start.Image = System.Drawing.Image.FromFile("img/bt_start.gif")
     OPB_Start.Visible = True
     OPB_Start.Enabled = True
   End Sub
@@ -782,7 +782,7 @@ lb_Error:
     If Me.OPB_Start.Enabled = True Or Me.OBt_Start.Enabled = True Then
       OPB_Start.Visible = False
       OPB_Start.Enabled = False
-      OBt_Start.Image = System.Drawing.Image.FromFile("img\bt_start_over.gif")
+      OBt_Start.Image = System.Drawing.Image.FromFile("img/bt_start_over.gif")
       OBt_Start.Visible = True
       OBt_Start.Enabled = True
     End If
@@ -793,7 +793,7 @@ lb_Error:
   Public Sub OBt_Start_Disable()
     OBt_Start.Enabled = False
     OBt_Start.Visible = False
-    OPB_Start.Image = System.Drawing.Image.FromFile("img\bt_start_off.gif")
+    OPB_Start.Image = System.Drawing.Image.FromFile("img/bt_start_off.gif")
     OPB_Start.Visible = True
     OPB_Start.Enabled = False
   End Sub
@@ -858,7 +858,7 @@ lb_Error:
   Public Sub OBt_Stop_Enable()
     OBt_Stop.Visible = False
     OBt_Stop.Enabled = False
-    OPB_Stop.BackgroundImage = System.Drawing.Image.FromFile("img\bt_stop.gif")
+    OPB_Stop.BackgroundImage = System.Drawing.Image.FromFile("img/bt_stop.gif")
     OPB_Stop.Visible = True
     OPB_Stop.Enabled = True
   End Sub
@@ -870,7 +870,7 @@ lb_Error:
     If Me.OPB_Stop.Enabled = True Or Me.OBt_Stop.Enabled = True Then
       OPB_Stop.Visible = False
       OPB_Stop.Enabled = False
-      OBt_Stop.BackgroundImage = System.Drawing.Image.FromFile("img\bt_stop_over.gif")
+      OBt_Stop.BackgroundImage = System.Drawing.Image.FromFile("img/bt_stop_over.gif")
       OBt_Stop.Visible = True
       OBt_Stop.Enabled = True
     End If
@@ -881,7 +881,7 @@ lb_Error:
   Public Sub OBt_Stop_Disable()
     OBt_Stop.Visible = False
     OBt_Stop.Enabled = False
-    OPB_Stop.BackgroundImage = System.Drawing.Image.FromFile("img\bt_stop_off.gif")
+    OPB_Stop.BackgroundImage = System.Drawing.Image.FromFile("img/bt_stop_off.gif")
     OPB_Stop.Visible = True
     OPB_Stop.Enabled = False
   End Sub
@@ -973,7 +973,7 @@ lb_Error:
   Public Sub OBt_Close_Enable()
     OBt_Close.Visible = False
     OBt_Close.Enabled = False
-    OPB_Close.BackgroundImage = System.Drawing.Image.FromFile("img\bt_close.gif")
+    OPB_Close.BackgroundImage = System.Drawing.Image.FromFile("img/bt_close.gif")
     OPB_Close.Visible = True
     OPB_Close.Enabled = True
   End Sub
@@ -985,7 +985,7 @@ lb_Error:
     If Me.OPB_Close.Enabled = True Or Me.OBt_Close.Enabled = True Then
       OPB_Close.Visible = False
       OPB_Close.Enabled = False
-      OBt_Close.BackgroundImage = System.Drawing.Image.FromFile("img\bt_close_over.gif")
+      OBt_Close.BackgroundImage = System.Drawing.Image.FromFile("img/bt_close_over.gif")
       OBt_Close.Visible = True
       OBt_Close.Enabled = True
     End If
@@ -996,7 +996,7 @@ lb_Error:
   Public Sub OBt_Close_Disable()
     OBt_Close.Visible = False
     OBt_Close.Enabled = False
-    OPB_Close.BackgroundImage = System.Drawing.Image.FromFile("img\bt_close_off.gif")
+    OPB_Close.BackgroundImage = System.Drawing.Image.FromFile("img/bt_close_off.gif")
     OPB_Close.Visible = True
     OPB_Close.Enabled = False
   End Sub
@@ -1072,7 +1072,7 @@ lb_Error:
   Public Sub OBt_Key_Enable()
     OBt_Key.Visible = False
     OBt_Key.Enabled = False
-    OPB_Key.BackgroundImage = System.Drawing.Image.FromFile("img\bt_key.gif")
+    OPB_Key.BackgroundImage = System.Drawing.Image.FromFile("img/bt_key.gif")
     OPB_Key.Visible = True
     OPB_Key.Enabled = True
   End Sub
@@ -1084,7 +1084,7 @@ lb_Error:
     If Me.OPB_Key.Enabled = True Or Me.OBt_Key.Enabled = True Then
       OPB_Key.Visible = False
       OPB_Key.Enabled = False
-      OBt_Key.BackgroundImage = System.Drawing.Image.FromFile("img\bt_key_over.gif")
+      OBt_Key.BackgroundImage = System.Drawing.Image.FromFile("img/bt_key_over.gif")
       OBt_Key.Visible = True
       OBt_Key.Enabled = True
     End If
@@ -1095,7 +1095,7 @@ lb_Error:
   Public Sub OBt_Key_Disable()
     OBt_Key.Visible = False
     OBt_Key.Enabled = False
-    OPB_Key.BackgroundImage = System.Drawing.Image.FromFile("img\bt_key_off.gif")
+    OPB_Key.BackgroundImage = System.Drawing.Image.FromFile("img/bt_key_off.gif")
     OPB_Key.Visible = True
     OPB_Key.Enabled = False
     OBt_Key_Enable()
@@ -1147,7 +1147,7 @@ lb_Error:
   Public Sub OBt_Lang_Enable()
     OBt_Lang.Visible = False
     OBt_Lang.Enabled = False
-    OPB_Lang.BackgroundImage = System.Drawing.Image.FromFile("img\bt_lang.gif")
+    OPB_Lang.BackgroundImage = System.Drawing.Image.FromFile("img/bt_lang.gif")
     OPB_Lang.Visible = True
     OPB_Lang.Enabled = True
   End Sub
@@ -1159,7 +1159,7 @@ lb_Error:
     If Me.OPB_Lang.Enabled = True Or Me.OBt_Lang.Enabled = True Then
       OPB_Lang.Visible = False
       OPB_Lang.Enabled = False
-      OBt_Lang.BackgroundImage = System.Drawing.Image.FromFile("img\bt_lang_over.gif")
+      OBt_Lang.BackgroundImage = System.Drawing.Image.FromFile("img/bt_lang_over.gif")
       OBt_Lang.Visible = True
       OBt_Lang.Enabled = True
     End If
@@ -1170,7 +1170,7 @@ lb_Error:
   Public Sub OBt_Lang_Disable()
     OBt_Lang.Visible = False
     OBt_Lang.Enabled = False
-    OPB_Lang.BackgroundImage = System.Drawing.Image.FromFile("img\bt_lang_off.gif")
+    OPB_Lang.BackgroundImage = System.Drawing.Image.FromFile("img/bt_lang_off.gif")
     OPB_Lang.Visible = True
     OPB_Lang.Enabled = False
   End Sub
@@ -1218,7 +1218,7 @@ lb_Error:
   Public Sub OBt_Help_Enable()
     OBt_Help.Visible = False
     OBt_Help.Enabled = False
-    OPB_Help.BackgroundImage = System.Drawing.Image.FromFile("img\bt_help.gif")
+    OPB_Help.BackgroundImage = System.Drawing.Image.FromFile("img/bt_help.gif")
     OPB_Help.Visible = True
     OPB_Help.Enabled = True
   End Sub
@@ -1230,7 +1230,7 @@ lb_Error:
     If Me.OPB_Help.Enabled = True Or Me.OBt_Help.Enabled = True Then
       OPB_Help.Visible = False
       OPB_Help.Enabled = False
-      OBt_Help.BackgroundImage = System.Drawing.Image.FromFile("img\bt_help_over.gif")
+      OBt_Help.BackgroundImage = System.Drawing.Image.FromFile("img/bt_help_over.gif")
       OBt_Help.Visible = True
       OBt_Help.Enabled = True
     End If
@@ -1241,7 +1241,7 @@ lb_Error:
   Public Sub OBt_Help_Disable()
     OBt_Help.Visible = False
     OBt_Help.Enabled = False
-    OPB_Help.BackgroundImage = System.Drawing.Image.FromFile("img\bt_help_off.gif")
+    OPB_Help.BackgroundImage = System.Drawing.Image.FromFile("img/bt_help_off.gif")
     OPB_Help.Visible = True
     OPB_Help.Enabled = False
   End Sub
@@ -1286,7 +1286,7 @@ lb_Error:
   Public Sub OBt_About_Enable()
     OBt_About.Visible = False
     OBt_About.Enabled = False
-    OPB_About.BackgroundImage = System.Drawing.Image.FromFile("img\bt_about.gif")
+    OPB_About.BackgroundImage = System.Drawing.Image.FromFile("img/bt_about.gif")
     OPB_About.Visible = True
     OPB_About.Enabled = True
   End Sub
@@ -1298,7 +1298,7 @@ lb_Error:
     If Me.OPB_About.Enabled = True Or Me.OBt_About.Enabled = True Then
       OPB_About.Visible = False
       OPB_About.Enabled = False
-      OBt_About.BackgroundImage = System.Drawing.Image.FromFile("img\bt_about_over.gif")
+      OBt_About.BackgroundImage = System.Drawing.Image.FromFile("img/bt_about_over.gif")
       OBt_About.Visible = True
       OBt_About.Enabled = True
     End If
@@ -1309,7 +1309,7 @@ lb_Error:
   Public Sub OBt_About_Disable()
     OBt_About.Visible = False
     OBt_About.Enabled = False
-    OPB_About.BackgroundImage = System.Drawing.Image.FromFile("img\bt_about_off.gif")
+    OPB_About.BackgroundImage = System.Drawing.Image.FromFile("img/bt_about_off.gif")
     OPB_About.Visible = True
     OPB_About.Enabled = False
   End Sub

@@ -81,10 +81,10 @@ Public Class LocParser
         handler_FileName = System.Text.RegularExpressions.Regex.Replace(handler_FileName, System.Text.RegularExpressions.Regex.Escape("|") & "+", "_")
         handler_FileName = System.Text.RegularExpressions.Regex.Replace(handler_FileName, "\s+", "_")
         '
-        F_EngineConfig = D_Data & "\" & is_EngineName & ".dat"
-        F_Xml = D_Tmp & "\" & handler_FileName & ".xml"
-        F_Log = D_Log & "\" & handler_FileName & ".log"
-        F_LogError = D_Tmp & "\" & handler_FileName & ".error"
+        F_EngineConfig = D_Data & "/" & is_EngineName & ".dat"
+        F_Xml = D_Tmp & "/" & handler_FileName & ".xml"
+        F_Log = D_Log & "/" & handler_FileName & ".log"
+        F_LogError = D_Tmp & "/" & handler_FileName & ".error"
         '
         '
         b_FlagEngineBuild = ihs2DT_Engine.Item("EngineUpdate")

@@ -1,0 +1,96 @@
+' Test helpers: the run folder (the test output folder, where the build put conf/, lang/, img/, log/
+' and data/), the server stand-in started from it, and the closing of dialogs and message boxes.
+Imports System.IO
+Imports System.Reflection
+
+Public Module RunFolder
+
+  Private O_Server As Diagnostics.Process
+  Public ls_BoxTitle As New List(Of String)
+
+  ' Called first by every test class: nothing of the program is touched before the working folder
+  ' is the run folder and the stand-in answers.
+  Public Sub Prepare()
+    If O_Server Is Nothing Then
+      Environment.CurrentDirectory = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location)
+      If Directory.Exists("stub/store") Then Directory.Delete("stub/store", True)
+      O_Server = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", "SeoServer.exe") With {.UseShellExecute = False})
+      AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() O_Server.Kill()
+      Dim s_Page As String = ""
+      For i As Integer = 1 To 100
+        If LocHttp.HttpGetPage("http://localhost:18931/data/engine.dat", s_Page) Then Exit For
+        Threading.Thread.Sleep(100)
+      Next
+    End If
+    For Each F_Conf As String In {GetAccountFile(), GetAuditFile(), GetHistoryFile()}
+      File.Delete(F_Conf)
+    Next
+    OL_Key = Nothing
+    OL_Audit = New LocAudit()
+    OL_History = New LocHistory()
+    ls_BoxTitle.Clear()
+  End Sub
+
+  ' A control or field of a form, found by its name whatever its access.
+  Public Function Ctl(ByVal iO_Object As Object, ByVal is_Name As String) As Object
+    Dim O_Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
+    Dim O_Property As PropertyInfo = iO_Object.GetType().GetProperty(is_Name, O_Flags)
+    If O_Property IsNot Nothing Then Return O_Property.GetValue(iO_Object)
+    Return iO_Object.GetType().GetField(is_Name, O_Flags).GetValue(iO_Object)
+  End Function
+
+  ' The main window as the program opens it.
+  Public Function NewMain() As IhmMain
+    Dim O_Main As New IhmMain()
+    O_Main.Show()
+    Application.DoEvents()
+    Return O_Main
+  End Function
+
+  ' The address the embedded browser was last sent to, and its post data.
+  Public Function Browser(ByVal iO_Main As IhmMain) As AxSHDocVw.AxWebBrowser
+    Return Ctl(iO_Main, "O_IEWebBrowser")
+  End Function
+
+  ' Runs iO_Action on the next modal form of type T (or message box, for T = Form) once it shows;
+  ' message boxes met before it are closed and their titles kept in ls_BoxTitle.
+  Public Sub OnDialog(Of T As Form)(ByVal iO_Action As Action(Of T))
+    Dim O_Timer As New Timer With {.Interval = 50}
+    AddHandler O_Timer.Tick,
+      Sub()
+        For Each O_Form As Form In Application.OpenForms
+          If O_Form.Modal AndAlso O_Form.Visible Then
+            If O_Form.GetType().Name = "MessageBoxForm" AndAlso Not GetType(T) Is GetType(Form) Then
+              ls_BoxTitle.Add(O_Form.Text)
+              O_Form.Close()
+            ElseIf TypeOf O_Form Is T Then
+              O_Timer.Stop()
+              iO_Action(O_Form)
+            End If
+            Exit For
+          End If
+        Next
+      End Sub
+    O_Timer.Start()
+  End Sub
+
+  ' Closes the message boxes shown from now on, keeping their titles in ls_BoxTitle.
+  Public Sub CloseBoxes()
+    OnDialog(Of Form)(Sub(O_Box)
+                        ls_BoxTitle.Add(O_Box.Text)
+                        O_Box.Close()
+                        CloseBoxes()
+                      End Sub)
+  End Sub
+
+  ' Pumps the window messages until the condition holds or the seconds run out.
+  Public Function WaitFor(ByVal iO_Condition As Func(Of Boolean), Optional ByVal ii_Seconds As Integer = 60) As Boolean
+    Dim O_End As DateTime = DateTime.Now.AddSeconds(ii_Seconds)
+    While Not iO_Condition() And DateTime.Now < O_End
+      Application.DoEvents()
+      Threading.Thread.Sleep(20)
+    End While
+    Return iO_Condition()
+  End Function
+
+End Module
