@@ -7,8 +7,8 @@ dotnet build tests/SeoWebRanking.Tests/SeoWebRanking.Tests.vbproj -nologo -v q
 cd tests/SeoWebRanking.Tests/bin/Debug/net48
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 if [ -z "$DISPLAY" ]; then x="xvfb-run -a -s -nolisten\ tcp"; else x=""; fi
-$x timeout 1500 mono "$runner" SeoWebRanking.Tests.dll -parallel none -noappdomain "$@" | tee ../../../test.log
-total=$(sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' ../../../test.log)
+$x timeout 1500 mono "$runner" SeoWebRanking.Tests.dll -parallel none -noappdomain "$@" | tee test.log
+total=$(sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' test.log)
 set -- $total
 echo "$(($1 - $2 - $3 - $4)) passed, $(($2 + $3)) failed, $4 skipped"
 [ "$(($2 + $3))" = 0 ]

@@ -1,0 +1,59 @@
+Imports System.IO
+
+Public Class RunTests
+
+  Public Sub New()
+    Prepare()
+  End Sub
+
+  ' Behind the key check: a key built from a login and password, and an audit of two engines of
+  ' one country.
+  Private Function StartRun(ByVal is_Query As String) As IhmMain
+    Dim O_Main As IhmMain = NewMain()
+    OL_Key = New LocKey("user", "secret")
+    OL_Audit = New LocAudit(is_Query, "www.rankme.fr", 50, New Hashtable From {{"fr.seek.fr", True}, {"fr.trouve.fr", True}})
+    Assert.True(OL_ClassMain.ThreadStart())
+    Return O_Main
+  End Function
+
+  <Fact>
+  Public Sub RunReportsEveryEngineThenEndsTheAudit()
+    Dim O_Main As IhmMain = StartRun("seo tools")
+    Assert.True(Ctl(O_Main, "OPB_Stop").Enabled)
+    Assert.False(Ctl(O_Main, "OPB_Start").Enabled Or Ctl(O_Main, "OPB_Audit").Enabled Or Ctl(O_Main, "OPB_Key").Enabled Or Ctl(O_Main, "OPB_Close").Enabled)
+
+    Assert.True(WaitFor(Function() Ctl(O_Main, "OPB_Start").Enabled))
+    Dim s_Audit As String = "stub/store/audit-" & OL_Audit.GetAuditId()
+    Assert.True(File.Exists(s_Audit & ".request.xml"))
+    Assert.True(File.Exists(s_Audit & ".end"))
+    For Each s_Engine As String In {"fr.seek.fr", "fr.trouve.fr"}
+      Dim s_Report As String = File.ReadAllText(s_Audit & "-" & s_Engine & ".xml")
+      Assert.Contains("<TotalResult>" & If(s_Engine = "fr.seek.fr", 63, 70) & "</TotalResult>", s_Report)
+      Assert.Contains("<Position>4</Position>" & vbCrLf & "      <Url>http://www.rankme.fr</Url>", s_Report)
+      Assert.Contains("<Position>17</Position>" & vbCrLf & "      <Url>http://www.rankme.fr/tools</Url>", s_Report)
+      Assert.Contains("<Position>50</Position>", s_Report)
+      Assert.DoesNotContain("<Position>51</Position>", s_Report)
+    Next
+    Assert.Equal({True, True, False, True, True}, {Ctl(O_Main, "OPB_Audit").Enabled, Ctl(O_Main, "OPB_Key").Enabled, Ctl(O_Main, "OPB_Stop").Enabled, Ctl(O_Main, "OPB_Close").Enabled, Ctl(O_Main, "OPB_Start").Enabled})
+    Assert.Equal(GetIEAuthenticateUrl(), Browser(O_Main).LocationURL)
+    Assert.Contains("out_domain=rankme.fr&out_tld=fr", Browser(O_Main).Text)
+    Assert.Empty(Directory.GetFiles("tmp", "*.xml").Where(Function(s) Not s.EndsWith("AuditRequest.xml")))
+    O_Main.Dispose()
+  End Sub
+
+  <Fact>
+  Public Sub StopDuringARunResetsTheButtonsAndSendsTheCancelReport()
+    Dim O_Main As IhmMain = StartRun("seo tools")
+    Assert.True(WaitFor(Function() Directory.GetFiles("log", "*fr.seek.fr*.log").Any(Function(s) File.ReadAllText(s).Contains("http get chart page 1"))))
+    O_Main.OBt_Stop_Over()
+    CType(Ctl(O_Main, "OBt_Stop"), Button).PerformClick()
+
+    Assert.Equal({True, True, False, True, True}, {Ctl(O_Main, "OPB_Audit").Enabled, Ctl(O_Main, "OPB_Key").Enabled, Ctl(O_Main, "OPB_Stop").Enabled, Ctl(O_Main, "OPB_Close").Enabled, Ctl(O_Main, "OPB_Start").Enabled})
+    Dim s_Audit As String = "stub/store/audit-" & OL_Audit.GetAuditId()
+    Assert.Contains("<Message>User Abort</Message>", File.ReadAllText(s_Audit & "-fr.seek.fr.cancel.xml"))
+    Assert.False(File.Exists(s_Audit & "-fr.seek.fr.xml"))
+    Assert.False(File.Exists(s_Audit & ".end"))
+    O_Main.Dispose()
+  End Sub
+
+End Class
