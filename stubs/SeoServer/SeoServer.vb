@@ -68,10 +68,14 @@ Module SeoServer
       O_Context.Response.StatusCode = 404
       s_Page = "<html><body>Not found</body></html>"
     End If
-    Dim ab_Page As Byte() = Encoding.UTF8.GetBytes(s_Page)
-    O_Context.Response.ContentType = "text/html; charset=utf-8"
-    O_Context.Response.OutputStream.Write(ab_Page, 0, ab_Page.Length)
-    O_Context.Response.Close()
+    Try
+      Dim ab_Page As Byte() = Encoding.UTF8.GetBytes(s_Page)
+      O_Context.Response.ContentType = "text/html; charset=utf-8"
+      O_Context.Response.OutputStream.Write(ab_Page, 0, ab_Page.Length)
+      O_Context.Response.Close()
+    Catch ex As Exception
+      ' the program went away before the answer (a stopped run)
+    End Try
   End Sub
 
   ' Keeps the file of a multipart upload (the first part), or the whole body of any other post.

@@ -13,7 +13,10 @@ Public Module RunFolder
   Public Sub Prepare()
     If O_Server Is Nothing Then
       Environment.CurrentDirectory = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location)
-      If Directory.Exists("stub/store") Then Directory.Delete("stub/store", True)
+      For Each D_Old As String In {"stub/store", "tmp", "log"}
+        If Directory.Exists(D_Old) Then Directory.Delete(D_Old, True)
+      Next
+      Directory.CreateDirectory("log")
       O_Server = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", "SeoServer.exe") With {.UseShellExecute = False})
       AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() O_Server.Kill()
       Dim s_Page As String = ""
@@ -25,10 +28,19 @@ Public Module RunFolder
     For Each F_Conf As String In {GetAccountFile(), GetAuditFile(), GetHistoryFile()}
       File.Delete(F_Conf)
     Next
+    For Each O_Form As Form In Application.OpenForms.Cast(Of Form).ToList()
+      O_Form.Dispose()
+    Next
     OL_Key = Nothing
     OL_Audit = New LocAudit()
     OL_History = New LocHistory()
     ls_BoxTitle.Clear()
+    lO_Pending.Clear()
+    If O_Timer Is Nothing Then
+      O_Timer = New Timer With {.Interval = 50}
+      AddHandler O_Timer.Tick, Sub() Answer()
+      O_Timer.Start()
+    End If
   End Sub
 
   ' A control or field of a form, found by its name whatever its access.
@@ -52,35 +64,27 @@ Public Module RunFolder
     Return Ctl(iO_Main, "O_IEWebBrowser")
   End Function
 
-  ' Runs iO_Action on the next modal form of type T (or message box, for T = Form) once it shows;
-  ' message boxes met before it are closed and their titles kept in ls_BoxTitle.
-  Public Sub OnDialog(Of T As Form)(ByVal iO_Action As Action(Of T))
-    Dim O_Timer As New Timer With {.Interval = 50}
-    AddHandler O_Timer.Tick,
-      Sub()
-        For Each O_Form As Form In Application.OpenForms
-          If O_Form.Modal AndAlso O_Form.Visible Then
-            If O_Form.GetType().Name = "MessageBoxForm" AndAlso Not GetType(T) Is GetType(Form) Then
-              ls_BoxTitle.Add(O_Form.Text)
-              O_Form.Close()
-            ElseIf TypeOf O_Form Is T Then
-              O_Timer.Stop()
-              iO_Action(O_Form)
-            End If
-            Exit For
-          End If
-        Next
-      End Sub
-    O_Timer.Start()
+  ' Answers the modal forms from a timer on this thread, which ticks while a modal form or WaitFor
+  ' pumps the messages: a message box is closed and its title kept in ls_BoxTitle, and the next
+  ' dialog of the type each OnDialog names gets its action.
+  Private O_Timer As Timer
+  Private lO_Pending As New List(Of KeyValuePair(Of Type, Action(Of Form)))
+
+  Private Sub Answer()
+    For Each O_Form As Form In Application.OpenForms.Cast(Of Form).ToList()
+      If O_Form.Modal AndAlso O_Form.Visible AndAlso O_Form.GetType().Name = "MessageBoxForm" Then
+        ls_BoxTitle.Add(O_Form.Text)
+        O_Form.Close()
+      ElseIf O_Form.Modal AndAlso O_Form.Visible AndAlso lO_Pending.Count > 0 AndAlso lO_Pending(0).Key.IsInstanceOfType(O_Form) Then
+        ' posted, not run in the tick, so that the timer ticks again for what the action opens
+        O_Form.BeginInvoke(lO_Pending(0).Value, O_Form)
+        lO_Pending.RemoveAt(0)
+      End If
+    Next
   End Sub
 
-  ' Closes the message boxes shown from now on, keeping their titles in ls_BoxTitle.
-  Public Sub CloseBoxes()
-    OnDialog(Of Form)(Sub(O_Box)
-                        ls_BoxTitle.Add(O_Box.Text)
-                        O_Box.Close()
-                        CloseBoxes()
-                      End Sub)
+  Public Sub OnDialog(Of T As Form)(ByVal iO_Action As Action(Of T))
+    lO_Pending.Add(New KeyValuePair(Of Type, Action(Of Form))(GetType(T), Sub(O_Form) iO_Action(O_Form)))
   End Sub
 
   ' Pumps the window messages until the condition holds or the seconds run out.

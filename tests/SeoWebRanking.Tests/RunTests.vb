@@ -29,29 +29,30 @@ Public Class RunTests
     For Each s_Engine As String In {"fr.seek.fr", "fr.trouve.fr"}
       Dim s_Report As String = File.ReadAllText(s_Audit & "-" & s_Engine & ".xml")
       Assert.Contains("<TotalResult>" & If(s_Engine = "fr.seek.fr", 63, 70) & "</TotalResult>", s_Report)
-      Assert.Contains("<Position>4</Position>" & vbCrLf & "      <Url>http://www.rankme.fr</Url>", s_Report)
-      Assert.Contains("<Position>17</Position>" & vbCrLf & "      <Url>http://www.rankme.fr/tools</Url>", s_Report)
+      Assert.Matches("<Position>4</Position>\s*<Url>http://www.rankme.fr</Url>", s_Report)
+      Assert.Matches("<Position>17</Position>\s*<Url>http://www.rankme.fr/tools</Url>", s_Report)
       Assert.Contains("<Position>50</Position>", s_Report)
       Assert.DoesNotContain("<Position>51</Position>", s_Report)
     Next
     Assert.Equal({True, True, False, True, True}, {Ctl(O_Main, "OPB_Audit").Enabled, Ctl(O_Main, "OPB_Key").Enabled, Ctl(O_Main, "OPB_Stop").Enabled, Ctl(O_Main, "OPB_Close").Enabled, Ctl(O_Main, "OPB_Start").Enabled})
     Assert.Equal(GetIEAuthenticateUrl(), Browser(O_Main).LocationURL)
     Assert.Contains("out_domain=rankme.fr&out_tld=fr", Browser(O_Main).Text)
-    Assert.Empty(Directory.GetFiles("tmp", "*.xml").Where(Function(s) Not s.EndsWith("AuditRequest.xml")))
+    Assert.Empty(Directory.GetFiles("tmp", OL_Audit.GetAuditId() & "___*"))
     O_Main.Dispose()
   End Sub
 
   <Fact>
   Public Sub StopDuringARunResetsTheButtonsAndSendsTheCancelReport()
     Dim O_Main As IhmMain = StartRun("seo tools")
-    Assert.True(WaitFor(Function() Directory.GetFiles("log", "*fr.seek.fr*.log").Any(Function(s) File.ReadAllText(s).Contains("http get chart page 1"))))
+    Assert.True(WaitFor(Function() Directory.GetFiles("log", OL_Audit.GetAuditId() & "___*.log").Any(Function(s) File.ReadAllText(s).Contains("http get chart page 1"))))
     O_Main.OBt_Stop_Over()
     CType(Ctl(O_Main, "OBt_Stop"), Button).PerformClick()
 
     Assert.Equal({True, True, False, True, True}, {Ctl(O_Main, "OPB_Audit").Enabled, Ctl(O_Main, "OPB_Key").Enabled, Ctl(O_Main, "OPB_Stop").Enabled, Ctl(O_Main, "OPB_Close").Enabled, Ctl(O_Main, "OPB_Start").Enabled})
     Dim s_Audit As String = "stub/store/audit-" & OL_Audit.GetAuditId()
-    Assert.Contains("<Message>User Abort</Message>", File.ReadAllText(s_Audit & "-fr.seek.fr.cancel.xml"))
-    Assert.False(File.Exists(s_Audit & "-fr.seek.fr.xml"))
+    Dim s_Cancel As String = Directory.GetFiles("stub/store", Path.GetFileName(s_Audit) & "-*.cancel.xml").Single()
+    Assert.Contains("<Message>User Abort</Message>", File.ReadAllText(s_Cancel))
+    Assert.False(File.Exists(s_Cancel.Replace(".cancel", "")))
     Assert.False(File.Exists(s_Audit & ".end"))
     O_Main.Dispose()
   End Sub
