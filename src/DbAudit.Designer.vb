@@ -272,8 +272,10 @@ Partial Class DbAudit
         ' filling must be done after adding source and/or targeted tree view
         ' in function, otherwise dbl-click event will stop triggering
 		Me.FillTreeView
+		Me.Controls.Add(Me.OBt_AllSrc2Dst)
 		Me.Controls.Add(Me.OBt_Src2Dst)
 		Me.Controls.Add(Me.OBt_Dst2Src)
+		Me.Controls.Add(Me.OBt_AllDst2Src)
 		Me.Controls.Add(Me.OBt_Ok)
 		Me.Controls.Add(Me.OBt_Cancel)
 		

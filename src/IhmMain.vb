@@ -570,9 +570,8 @@ lb_Error:
     OS_DefaultUrl = OL_Audit.GetDefaultUrl()
     OI_MaxMatchPosition = OL_Audit.GetMaxMatchPosition()
     OHT_Engine = OL_Audit.GetEngineHash()
-    ' The dialog comes back until OL_Audit.IsOk() holds, whatever button closed it. Only the
-    ' query, URL and engines are reloaded between tries; the max match position keeps its first
-    ' value.
+    ' The dialog comes back until OL_Audit.IsOk() holds, whatever button closed it. The query,
+    ' URL, max match position and engines are reloaded between tries.
     Do
       ODB_Audit = New DbAudit(OS_Query, OS_DefaultUrl, OI_MaxMatchPosition, OHT_Engine)
       ODB_Audit.ShowDialog(Me)
@@ -583,6 +582,7 @@ lb_Error:
       Else
         OS_Query = OL_Audit.GetQuery()
         OS_DefaultUrl = OL_Audit.GetDefaultUrl()
+        OI_MaxMatchPosition = OL_Audit.GetMaxMatchPosition()
         OHT_Engine = OL_Audit.GetEngineHash()
 
         ' LOG
@@ -944,8 +944,7 @@ lb_Error:
     OL_Log.Log(" +---------- IHM Close Button Click Beginning ----------+")
 
     If OBt_Close.Enabled Then
-      ' IhmMain_Close always sets e.Cancel, so this Close() call does not close the form; the
-      ' exit comes from Application.Exit below.
+      ' IhmMain_Close always sets e.Cancel, so this Close() call does not close the form.
       Me.Close()
 
       ' remove the current log file
@@ -956,7 +955,10 @@ lb_Error:
       ' kept. The End log line below is reached only when the button is not enabled.
       OL_Log.Remove()
 
-      ' Exit Sub follows at once, so no code after Application.Exit runs in this handler.
+      ' Application.Exit raises Closing on every open form and gives up when one sets Cancel, so
+      ' IhmMain_Close is detached first: the forms close and the program ends. Exit Sub follows at
+      ' once, so no code after Application.Exit runs in this handler.
+      RemoveHandler MyBase.Closing, AddressOf IhmMain_Close
       Application.Exit()
       Exit Sub
     End If
@@ -1098,7 +1100,6 @@ lb_Error:
     OPB_Key.BackgroundImage = System.Drawing.Image.FromFile("img/bt_key_off.gif")
     OPB_Key.Visible = True
     OPB_Key.Enabled = False
-    OBt_Key_Enable()
   End Sub
 
 

@@ -178,12 +178,15 @@ Public Class LocAudit
                                                CStr( i_MaxMatchPosition ) & "'" )
                         Case "Engine"
                             XR_Xml.Read()
-                            ' Names are lowercased and duplicates ignored. This constructor never
-                            ' sets s_EngineTld.
+                            ' Names are lowercased and duplicates ignored. As in the constructor
+                            ' above, the first engine's prefix gives s_EngineTld.
                             If Not hs2b_Engine.ContainsKey( _
                                    XR_Xml.Value.ToLower() ) Then
                                 hs2b_Engine.Add( XR_Xml.Value.ToLower(), _
                                                  True )
+                            End If
+                            If s_EngineTld Is Nothing Then
+                                s_EngineTld = Regex.Replace( XR_Xml.Value.ToLower(), "^([^.]+).*", "$1" )
                             End If
                             [Global].OL_Log.Log( " ... Engine = '" & _
                                                XR_Xml.Value.ToLower() & "'" )

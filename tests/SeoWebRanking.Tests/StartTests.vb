@@ -1,7 +1,15 @@
+Imports System.IO
+
 Public Class StartTests
 
   Public Sub New()
     Prepare()
+  End Sub
+
+  Private Sub AssertButtons(ByVal iO_Main As IhmMain, ByVal is_On As String)
+    For Each s_Button As String In {"Key", "Audit", "Start", "Stop", "Lang", "Help", "About", "Close"}
+      Assert.True(is_On.Split(" "c).Contains(s_Button) = Ctl(iO_Main, "OPB_" & s_Button).Enabled, s_Button)
+    Next
   End Sub
 
   <Fact>
@@ -11,16 +19,65 @@ Public Class StartTests
     Assert.False(OL_Error.GetErrorFlag())
     Assert.Equal("SEO Web Ranking", O_Main.Text)
     Assert.Equal("fr", hs2s_Country2Tld("France"))
-    Assert.Equal(New String() {"fr.seek.fr", "fr.trouve.fr", "uk.lookup.uk", "uk.seek.uk"}, hs2DT_Engine.Keys.Cast(Of String).OrderBy(Function(s) s).ToArray())
+    Assert.Equal({"fr.seek.fr", "fr.trouve.fr", "uk.lookup.uk", "uk.seek.uk"}, hs2DT_Engine.Keys.Cast(Of String).OrderBy(Function(s) s))
     Assert.Equal("United Kingdom", hs2DT_Engine("uk.seek.uk").GetCountry())
-    For Each s_Button As String In {"Key", "Lang", "Help", "About", "Close"}
-      Assert.True(Ctl(O_Main, "OPB_" & s_Button).Enabled, s_Button)
-    Next
-    For Each s_Button As String In {"Audit", "Start", "Stop"}
-      Assert.False(Ctl(O_Main, "OPB_" & s_Button).Enabled, s_Button)
-    Next
+    AssertButtons(O_Main, "Key Lang Help About Close")
     Assert.Equal(GetIESubscriptionUrl(), Browser(O_Main).LocationURL)
     O_Main.Dispose()
+  End Sub
+
+  <Fact>
+  Public Sub NewVersionLeavesOnlyTheUtilityButtons()
+    Dim s_List As String = File.ReadAllText("stub/engine.dat")
+    File.WriteAllText("stub/engine.dat", OL_Crypt.EncryptData(OL_Crypt.DecryptData(s_List).Replace(">100</CurrentVersion>", ">101</CurrentVersion>")))
+    Try
+      Dim O_Main As IhmMain = NewMain()
+      Assert.Equal({"New version 30500"}, ls_BoxTitle)
+      AssertButtons(O_Main, "Lang Help About Close")
+      Assert.Equal(GetIENewVersion(), Browser(O_Main).LocationURL)
+      O_Main.Dispose()
+    Finally
+      File.WriteAllText("stub/engine.dat", s_List)
+    End Try
+  End Sub
+
+  <Fact>
+  Public Sub HelpAndAboutShowTheirPages()
+    Dim O_Main As IhmMain = NewMain()
+    For Each s_Button As String In {"Help", "About"}
+      CallByName(O_Main, "OBt_" & s_Button & "_Over", CallType.Method)
+      CType(Ctl(O_Main, "OBt_" & s_Button), Button).PerformClick()
+      Assert.Equal(If(s_Button = "Help", GetHelpUrl(), GetAboutUrl()), Browser(O_Main).LocationURL)
+    Next
+    O_Main.Dispose()
+  End Sub
+
+  <Fact>
+  Public Sub ResizeKeepsTheButtonsFromTheRightEdge()
+    Dim O_Main As IhmMain = NewMain()
+    O_Main.Size = New Drawing.Size(1200, 700)
+    Assert.Equal(CInt(1200 - 5 - 9.25 * 54), Ctl(O_Main, "OBt_Key").Left)
+    Assert.Equal(CInt(1200 - 5 - 1.25 * 54), Ctl(O_Main, "OPB_Close").Left)
+    Assert.Equal(New Drawing.Size(1193, 700 - 74), Browser(O_Main).Size)
+    O_Main.Dispose()
+  End Sub
+
+  ' Application.Exit ends every window message loop of the process after it, so this test runs in
+  ' a process of its own (run-tests.sh).
+  <Fact, Trait("Run", "Alone")>
+  Public Sub CloseEndsTheProgramAndRemovesItsLog()
+    Dim O_Main As IhmMain = NewMain()
+    Try
+      O_Main.Close()
+      Assert.True(O_Main.Visible)
+      O_Main.OBt_Close_Over()
+      CType(Ctl(O_Main, "OBt_Close"), Button).PerformClick()
+      Application.DoEvents()
+      Assert.True(O_Main.IsDisposed)
+      Assert.False(File.Exists(GetLogFile()))
+    Finally
+      OL_Log = New LocLog(GetLogFile())
+    End Try
   End Sub
 
 End Class
