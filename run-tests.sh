@@ -7,7 +7,7 @@ cd "$(dirname "$0")"
 dotnet build tests/SeoWebRanking.Tests/SeoWebRanking.Tests.vbproj -nologo -v q
 cd tests/SeoWebRanking.Tests/bin/Debug/net48
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
-if [ -z "$DISPLAY" ]; then x="xvfb-run -a -s -nolisten\ tcp"; else x=""; fi
+if [ -z "$DISPLAY" ]; then x="xvfb-run -a"; else x=""; fi
 : > test.log
 for part in -notrait -trait; do
   $x timeout 900 mono "$runner" SeoWebRanking.Tests.dll -parallel none -noappdomain $part Run=Alone "$@" | tee -a test.log
