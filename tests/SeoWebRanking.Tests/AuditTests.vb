@@ -10,10 +10,6 @@ Public Class AuditTests
     Return CType(Ctl(iO_Dialog, is_Tree), TreeView).Nodes.Cast(Of TreeNode).FirstOrDefault(Function(O_Node) O_Node.Text = is_Country)
   End Function
 
-  Private Sub Click(ByVal iO_Form As Form, ByVal is_Button As String)
-    CType(Ctl(iO_Form, is_Button), Button).PerformClick()
-  End Sub
-
   ' Behind the key check: the Audit button on, as an accepted key leaves it. A refused audit
   ' brings the dialog back with what was entered; an accepted one is saved and started.
   <Fact>

@@ -51,6 +51,10 @@ Public Module RunFolder
     Return iO_Object.GetType().GetField(is_Name, O_Flags).GetValue(iO_Object)
   End Function
 
+  Public Sub Click(ByVal iO_Form As Form, ByVal is_Button As String)
+    CType(Ctl(iO_Form, is_Button), Button).PerformClick()
+  End Sub
+
   ' The main window as the program opens it.
   Public Function NewMain() As IhmMain
     Dim O_Main As New IhmMain()

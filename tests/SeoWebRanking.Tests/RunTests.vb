@@ -46,7 +46,7 @@ Public Class RunTests
     Dim O_Main As IhmMain = StartRun("seo tools")
     Assert.True(WaitFor(Function() Directory.GetFiles("log", OL_Audit.GetAuditId() & "___*.log").Any(Function(s) File.ReadAllText(s).Contains("http get chart page 1"))))
     O_Main.OBt_Stop_Over()
-    CType(Ctl(O_Main, "OBt_Stop"), Button).PerformClick()
+    Click(O_Main, "OBt_Stop")
 
     Assert.Equal({True, True, False, True, True}, {Ctl(O_Main, "OPB_Audit").Enabled, Ctl(O_Main, "OPB_Key").Enabled, Ctl(O_Main, "OPB_Stop").Enabled, Ctl(O_Main, "OPB_Close").Enabled, Ctl(O_Main, "OPB_Start").Enabled})
     Dim s_Audit As String = "stub/store/audit-" & OL_Audit.GetAuditId()
@@ -55,6 +55,30 @@ Public Class RunTests
     Assert.False(File.Exists(s_Cancel.Replace(".cancel", "")))
     Assert.False(File.Exists(s_Audit & ".end"))
     O_Main.Dispose()
+  End Sub
+
+  ' One engine run against the stand-in with engine settings changed from the stand-in's own, kept
+  ' in data/ so that the parser reads them from there.
+  Private Function ParserRun(ByVal is_Query As String, ByVal is_From As String, ByVal is_Old As String, ByVal is_New As String) As Integer
+    OL_Key = New LocKey("user", "secret")
+    OL_Audit = New LocAudit(is_Query, "www.rankme.fr", 50, New Hashtable From {{"fr.case.fr", True}})
+    OL_Audit.SetAuditId(900 + Directory.GetFiles("stub/store").Length)
+    File.WriteAllText(GetEngineFile("fr.case.fr"), OL_Crypt.EncryptData(OL_Crypt.DecryptData(File.ReadAllText("stub/" & is_From & ".dat")).Replace(is_Old, is_New)))
+    Dim O_Parser As New LocParser("fr.case.fr", New Hashtable From {{"EngineUpdate", False}})
+    Assert.True(O_Parser.ThreadStart())
+    O_Parser.GetThread().Join()
+    Return O_Parser.GetErrorCode()
+  End Function
+
+  <Fact>
+  Public Sub ChartIntegrityDecidesTheReport()
+    Assert.Equal(0, ParserRun("seo tools", "fr.seek.fr", "<Engine>", "<Engine>"))
+    Assert.True(File.Exists("stub/store/audit-" & OL_Audit.GetAuditId() & "-fr.case.fr.xml"))
+    Assert.Equal(30400, ParserRun("seo tools", "fr.seek.fr", "About (", "Total (")) ' no total
+    Assert.Equal(30410, ParserRun("keyword density", "fr.trouve.fr", "<TotalPageFlag>1", "<TotalPageFlag>0")) ' 2 pages read as 2 results
+    Assert.Equal(30420, ParserRun("seo tools", "fr.seek.fr", "class=""next""", "class=""nxt""")) ' stops after page 1
+    Assert.Equal(30430, ParserRun("keyword density", "fr.seek.fr", "class=""r""", "class=""x""")) ' no result read
+    Assert.True(File.Exists("stub/store/audit-" & OL_Audit.GetAuditId() & "-fr.case.fr.error-30430.log"))
   End Sub
 
 End Class

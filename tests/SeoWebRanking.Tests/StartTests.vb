@@ -46,7 +46,7 @@ Public Class StartTests
     Dim O_Main As IhmMain = NewMain()
     For Each s_Button As String In {"Help", "About"}
       CallByName(O_Main, "OBt_" & s_Button & "_Over", CallType.Method)
-      CType(Ctl(O_Main, "OBt_" & s_Button), Button).PerformClick()
+      Click(O_Main, "OBt_" & s_Button)
       Assert.Equal(If(s_Button = "Help", GetHelpUrl(), GetAboutUrl()), Browser(O_Main).LocationURL)
     Next
     O_Main.Dispose()
@@ -71,7 +71,7 @@ Public Class StartTests
       O_Main.Close()
       Assert.True(O_Main.Visible)
       O_Main.OBt_Close_Over()
-      CType(Ctl(O_Main, "OBt_Close"), Button).PerformClick()
+      Click(O_Main, "OBt_Close")
       Application.DoEvents()
       Assert.True(O_Main.IsDisposed)
       Assert.False(File.Exists(GetLogFile()))
