@@ -6,7 +6,7 @@ set -e
 cd "$(dirname "$0")"
 dotnet build tests/SeoWebRanking.Tests/SeoWebRanking.Tests.vbproj -nologo -v q
 cd tests/SeoWebRanking.Tests/bin/Debug/net48
-runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
+runner="$(dotnet nuget locals global-packages -l | sed "s/^global-packages: //")xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 if [ -z "$DISPLAY" ]; then x="xvfb-run -a"; else x=""; fi
 : > test.log
 for part in -notrait -trait; do
