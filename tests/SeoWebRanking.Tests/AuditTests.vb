@@ -55,6 +55,7 @@ Public Class AuditTests
     Assert.Equal({"seo tools", "200"}, {Ctl(O_Dialog, "OTb_Query").Text, Ctl(O_Dialog, "OCB_MaxMatchPosition").Text})
     Assert.Equal("seek.uk", Node(O_Dialog, "OTV_Dst", "United Kingdom").Nodes.Cast(Of TreeNode).Single().Text)
     Assert.Equal(1, Node(O_Dialog, "OTV_Src", "United Kingdom").Nodes.Count)
+    O_Dialog.Dispose()
   End Sub
 
   <Fact>

@@ -76,6 +76,9 @@ Public Module RunFolder
 
   Private Sub Answer()
     For Each O_Form As Form In Application.OpenForms.Cast(Of Form).ToList()
+      ' Mono's finalizer of an undisposed form that had an owner (a message box over a dialog)
+      ' lays out the owner, whose fonts may be finalized already, and the process dies.
+      GC.SuppressFinalize(O_Form)
       If O_Form.Modal AndAlso O_Form.Visible AndAlso O_Form.GetType().Name = "MessageBoxForm" Then
         ls_BoxTitle.Add(O_Form.Text)
         O_Form.Close()
