@@ -55,6 +55,13 @@ Public Module RunFolder
     CType(Ctl(iO_Form, is_Button), Button).PerformClick()
   End Sub
 
+  ' Checks that exactly the buttons named (Key, Audit, ...) are on.
+  Public Sub AssertButtons(ByVal iO_Main As IhmMain, ByVal is_On As String)
+    For Each s_Button As String In {"Key", "Audit", "Start", "Stop", "Lang", "Help", "About", "Close"}
+      Assert.True(is_On.Split(" "c).Contains(s_Button) = Ctl(iO_Main, "OPB_" & s_Button).Enabled, s_Button)
+    Next
+  End Sub
+
   ' The main window as the program opens it.
   Public Function NewMain() As IhmMain
     Dim O_Main As New IhmMain()

@@ -19,8 +19,7 @@ Public Class RunTests
   <Fact>
   Public Sub RunReportsEveryEngineThenEndsTheAudit()
     Dim O_Main As IhmMain = StartRun("seo tools")
-    Assert.True(Ctl(O_Main, "OPB_Stop").Enabled)
-    Assert.False(Ctl(O_Main, "OPB_Start").Enabled Or Ctl(O_Main, "OPB_Audit").Enabled Or Ctl(O_Main, "OPB_Key").Enabled Or Ctl(O_Main, "OPB_Close").Enabled)
+    AssertButtons(O_Main, "Stop Lang Help About")
 
     Assert.True(WaitFor(Function() Ctl(O_Main, "OPB_Start").Enabled))
     Dim s_Audit As String = "stub/store/audit-" & OL_Audit.GetAuditId()
@@ -34,7 +33,7 @@ Public Class RunTests
       Assert.Contains("<Position>50</Position>", s_Report)
       Assert.DoesNotContain("<Position>51</Position>", s_Report)
     Next
-    Assert.Equal({True, True, False, True, True}, {Ctl(O_Main, "OPB_Audit").Enabled, Ctl(O_Main, "OPB_Key").Enabled, Ctl(O_Main, "OPB_Stop").Enabled, Ctl(O_Main, "OPB_Close").Enabled, Ctl(O_Main, "OPB_Start").Enabled})
+    AssertButtons(O_Main, "Key Audit Start Lang Help About Close")
     Assert.Equal(GetIEAuthenticateUrl(), Browser(O_Main).LocationURL)
     Assert.Contains("out_domain=rankme.fr&out_tld=fr", Browser(O_Main).Text)
     Assert.Empty(Directory.GetFiles("tmp", OL_Audit.GetAuditId() & "___*"))
@@ -48,7 +47,7 @@ Public Class RunTests
     O_Main.OBt_Stop_Over()
     Click(O_Main, "OBt_Stop")
 
-    Assert.Equal({True, True, False, True, True}, {Ctl(O_Main, "OPB_Audit").Enabled, Ctl(O_Main, "OPB_Key").Enabled, Ctl(O_Main, "OPB_Stop").Enabled, Ctl(O_Main, "OPB_Close").Enabled, Ctl(O_Main, "OPB_Start").Enabled})
+    AssertButtons(O_Main, "Key Audit Start Lang Help About Close")
     Dim s_Audit As String = "stub/store/audit-" & OL_Audit.GetAuditId()
     Dim s_Cancel As String = Directory.GetFiles("stub/store", Path.GetFileName(s_Audit) & "-*.cancel.xml").Single()
     Assert.Contains("<Message>User Abort</Message>", File.ReadAllText(s_Cancel))

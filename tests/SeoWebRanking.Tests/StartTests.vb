@@ -6,12 +6,6 @@ Public Class StartTests
     Prepare()
   End Sub
 
-  Private Sub AssertButtons(ByVal iO_Main As IhmMain, ByVal is_On As String)
-    For Each s_Button As String In {"Key", "Audit", "Start", "Stop", "Lang", "Help", "About", "Close"}
-      Assert.True(is_On.Split(" "c).Contains(s_Button) = Ctl(iO_Main, "OPB_" & s_Button).Enabled, s_Button)
-    Next
-  End Sub
-
   <Fact>
   Public Sub StartLoadsEverythingAndOpensWithoutKey()
     Dim O_Main As IhmMain = NewMain()
