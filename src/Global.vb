@@ -1042,6 +1042,8 @@ Public Class [Global]
 
     Label_Error:
 
+      ' A failed download has set its own error; that one is kept.
+      If i_ErrorCode = 0 Then i_ErrorCode = OL_Error.GetErrorCode()
       is_Error = GetString(OL_None, i_ErrorCode) 
 
       OL_Error.SetError( True, i_ErrorCode, is_Error )

@@ -10,6 +10,11 @@ Public Class AxWebBrowser
 
   Private s_LocationURL As String = ""
 
+  ' The post data's "&" are shown as they are, not taken as mnemonic markers.
+  Public Sub New()
+    UseMnemonic = False
+  End Sub
+
   Public Property OcxState As AxHost.State
 
   Public ReadOnly Property LocationURL As String

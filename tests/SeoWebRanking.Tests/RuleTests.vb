@@ -124,4 +124,18 @@ Public Class RuleTests
     End Try
   End Sub
 
+  <Fact>
+  Public Sub EngineListKeepsTheErrorOfAFailedDownload()
+    Dim s_Url As String = s_UrlBase
+    Try
+      s_UrlBase = "http://localhost:1/"
+      Assert.False(EngineListControl())
+      Assert.Equal(130600, OL_Error.GetErrorCode())
+      Assert.Equal(GetString(OL_None, 130600), OL_Error.GetErrorMessage())
+      Assert.NotEmpty(OL_Error.GetErrorMessage())
+    Finally
+      s_UrlBase = s_Url
+    End Try
+  End Sub
+
 End Class

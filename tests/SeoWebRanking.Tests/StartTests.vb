@@ -17,6 +17,13 @@ Public Class StartTests
     Assert.Equal("United Kingdom", hs2DT_Engine("uk.seek.uk").GetCountry())
     AssertButtons(O_Main, "Key Lang Help About Close")
     Assert.Equal(GetIESubscriptionUrl(), Browser(O_Main).LocationURL)
+    ' Laid out in pixels as designed, each button inside the window and apart from the others.
+    Assert.Equal(930, O_Main.ClientSize.Width)
+    Dim lO_Button As List(Of Control) = {"Key", "Audit", "Start", "Stop", "Lang", "Help", "About", "Close"}.Select(Function(s) CType(Ctl(O_Main, "OBt_" & s), Control)).ToList()
+    For Each O_Button As Control In lO_Button
+      Assert.True(O_Main.ClientRectangle.Contains(O_Button.Bounds), O_Button.Name)
+      Assert.False(lO_Button.Any(Function(O) O IsNot O_Button AndAlso O.Bounds.IntersectsWith(O_Button.Bounds)), O_Button.Name)
+    Next
     O_Main.Dispose()
   End Sub
 
