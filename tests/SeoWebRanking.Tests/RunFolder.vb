@@ -55,9 +55,12 @@ Public Module RunFolder
     CType(Ctl(iO_Form, is_Button), Button).PerformClick()
   End Sub
 
+  ' The main window's buttons, left to right.
+  Public ReadOnly as_Button As String() = {"Key", "Audit", "Start", "Stop", "Lang", "Help", "About", "Close"}
+
   ' Checks that exactly the buttons named (Key, Audit, ...) are on.
   Public Sub AssertButtons(ByVal iO_Main As IhmMain, ByVal is_On As String)
-    For Each s_Button As String In {"Key", "Audit", "Start", "Stop", "Lang", "Help", "About", "Close"}
+    For Each s_Button As String In as_Button
       Assert.True(is_On.Split(" "c).Contains(s_Button) = Ctl(iO_Main, "OPB_" & s_Button).Enabled, s_Button)
     Next
   End Sub

@@ -19,7 +19,7 @@ Public Class StartTests
     Assert.Equal(GetIESubscriptionUrl(), Browser(O_Main).LocationURL)
     ' Laid out in pixels as designed, each button inside the window and apart from the others.
     Assert.Equal(930, O_Main.ClientSize.Width)
-    Dim lO_Button As List(Of Control) = {"Key", "Audit", "Start", "Stop", "Lang", "Help", "About", "Close"}.Select(Function(s) CType(Ctl(O_Main, "OBt_" & s), Control)).ToList()
+    Dim lO_Button As List(Of Control) = as_Button.Select(Function(s) CType(Ctl(O_Main, "OBt_" & s), Control)).ToList()
     For Each O_Button As Control In lO_Button
       Assert.True(O_Main.ClientRectangle.Contains(O_Button.Bounds), O_Button.Name)
       Assert.False(lO_Button.Any(Function(O) O IsNot O_Button AndAlso O.Bounds.IntersectsWith(O_Button.Bounds)), O_Button.Name)
