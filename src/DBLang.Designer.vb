@@ -58,6 +58,7 @@ Partial Public Class DbLang
       Next
 
     Catch ex As Exception
+      OL_Log.Log(" ... *** WARNING *** Exception : " & ex.ToString())
     End Try
 
     Me.OCB_Select.Sorted = True

@@ -49,6 +49,8 @@ Partial Public Class DbLang
       If Not LangHashBuild() Then
         GoTo L_Close
       End If
+      ' The page is refreshed in the restored language.
+      OCB_Select.Text = Ls_CurrentLanguage
     End If
 
     ' refresh text
@@ -59,7 +61,7 @@ Partial Public Class DbLang
     OL_Log.Log(" ... current browser url : " + Ls_CurrentBrowserUrl)
     ' The lang code is the first two characters of the name, so English gives En; shorter names
     ' throw here.
-    Ls_RefreshBrowserUrl = s_UrlBase + "/browse/tool/change-lang.php?lang=" + OCB_Select.Text.Substring(0, 2) + "&ref=" + Ls_CurrentBrowserUrl
+    Ls_RefreshBrowserUrl = s_UrlBase + "/browse/tool/change-lang.php?lang=" + OCB_Select.Text.Substring(0, 2) + "&ref=" + Uri.EscapeDataString(Ls_CurrentBrowserUrl)
     If Not OL_IhmMain.IeNavigate(Ls_RefreshBrowserUrl) Then
       OL_Log.Log(" ... unable to refresh current browser url " + Ls_RefreshBrowserUrl)
     End If

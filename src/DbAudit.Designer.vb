@@ -130,7 +130,7 @@ Partial Class DbAudit
 		Me.OTT_BubbleInfo.SetToolTip(Me.OLb_DefaultUrl, GetString(Me, "BubbleInfo.DefaultUrl"))
 
         ' Default url combo
-        Me.OCB_DefaultUrl.Name = "OCB_MaxMatchPosition"
+        Me.OCB_DefaultUrl.Name = "OCB_DefaultUrl"
         Me.OCB_DefaultUrl.Font = New System.Drawing.Font("Tahoma", 8.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.OCB_DefaultUrl.Location = New System.Drawing.Point(li_FormWidth - li_CBDefaultUrlWidth - li_CBDefaultUrlMarginRight - li_MarginRight, li_MarginTop)
         Me.OCB_DefaultUrl.Size = New System.Drawing.Size(li_CBDefaultUrlWidth, li_CBDefaultUrlHeight)

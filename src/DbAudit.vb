@@ -221,8 +221,8 @@ Public Class DbAudit
 
 
         ' Set max match position
-        If Not Regex.Match(OCB_MaxMatchPosition.Text, "\d+").Success Then
-            ' Text containing no digit falls back to i_MaxMatchPosition before the CInt below.
+        If Not Regex.Match(OCB_MaxMatchPosition.Text, "^\d+$").Success Then
+            ' Text that is not a plain number falls back to i_MaxMatchPosition before the CInt below.
             OCB_MaxMatchPosition.Text = CStr(i_MaxMatchPosition)
         End If
 
@@ -338,13 +338,15 @@ Public Class DbAudit
         ByVal e As System.EventArgs) _
         Handles OBt_AllSrc2Dst.Click
 
-        ' Each root check raises OTV_Src_AfterCheck, whose ControlTreeView call unchecks every
-        ' root whose text differs from the one just checked.
+        ' OTV_Src_AfterCheck is detached while every root is checked, so its ControlTreeView call
+        ' does not uncheck the other roots and every country moves.
         Dim iotn As New TreeNode
+        RemoveHandler OTV_Src.AfterCheck, AddressOf OTV_Src_AfterCheck
         For Each iotn In OTV_Src.Nodes
             iotn.Checked = True
             CheckAllChildNodes(iotn, iotn.Checked)
         Next
+        AddHandler OTV_Src.AfterCheck, AddressOf OTV_Src_AfterCheck
         BtMove_Click(OTV_Src, OTV_Dst)
     End Sub
 

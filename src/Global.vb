@@ -1117,14 +1117,13 @@ Public Class [Global]
               xml.Read
 
               ' An entry is created when Date is reached, from the last Name seen, so each Name
-              ' must precede its Date. A repeated engine name keeps the first entry.
-              If hs2DT_Engine.ContainsKey( is_EngineName ) = False Then
+              ' must precede its Date. A repeated engine name keeps the first entry. An engine
+              ' whose TLD has no entry in hs2O_Tld has no country and is left out; the rest of the
+              ' list is still read.
+              If hs2DT_Engine.ContainsKey( is_EngineName ) = False And hs2O_Tld.ContainsKey( "." + is_Tld ) Then
                 OL_EngineItem = New LocEngineItem( is_EngineName, is_Tld, xml.Value )
                 hs2DT_Engine.Add( is_EngineName, OL_EngineItem )
 
-                ' If hs2O_Tld holds no entry for "." plus the engine's TLD, the lookup yields
-                ' Nothing and calling GetIdent on it throws. The engine added on the line above
-                ' stays, but the rest of the list is not read.
                 OL_Log.Log( " ... add engine = " + is_EngineName + " from " & hs2O_Tld( "." + is_Tld ).GetIdent() & ", last update " & xml.Value )
               End If
           End Select

@@ -463,10 +463,10 @@ lb_Error:
     End If
 
     ' building post data
-    OS_PostData = "out_login=" & OL_Key.GetLogin()
+    OS_PostData = "out_login=" & Uri.EscapeDataString(OL_Key.GetLogin())
     ' OL_Key must already be built here. SoftInit calls this only after OL_Key was created and
-    ' passed Control().
-    OS_PostData &= "&out_password=" & OL_Key.GetPassword()
+    ' passed Control(). Login and password are URL-encoded, as a form post needs.
+    OS_PostData &= "&out_password=" & Uri.EscapeDataString(OL_Key.GetPassword())
     ' In VB, a String compared with = Nothing is also True for "", so an empty domain is treated
     ' like no domain. Only with a domain is OL_Audit read, which is why SoftInit can call this
     ' with Nothing when the audit file is missing.
@@ -477,11 +477,11 @@ lb_Error:
     End If
 
     ' LOG (password masked)
-    OL_Log.Log(" ... post data : " & Replace(OS_PostData, "&out_password=" & OL_Key.GetPassword(), "&out_password=****"))
+    OL_Log.Log(" ... post data : " & Replace(OS_PostData, "&out_password=" & Uri.EscapeDataString(OL_Key.GetPassword()), "&out_password=****"))
 
     ' Encode the string into a byte array. 
     OI_FormData = System.Text.Encoding.ASCII.GetBytes(OS_PostData)
-    OI_Headers = "Content-Type: application/x-www-form-urlencoded" & vbLf & vbCr
+    OI_Headers = "Content-Type: application/x-www-form-urlencoded" & vbCrLf
 
     ' redirection the web browser
     Try
@@ -1040,12 +1040,12 @@ lb_Error:
     ' Loop on the lang dialog box
     '
     Do
-      ' Like the audit dialog, this shows again until the entered key passes IsOk(), starting
-      ' from what was typed last.
+      ' The dialog itself stays open until the key passes and is saved; Cancel or the close box
+      ' ends the loop, whatever key was typed. Otherwise it shows again from what was typed last.
       ODB_Lang = New DbKey(OS_Login, OS_Password)
       ODB_Lang.ShowDialog(Me)
       ' if parameters are correct
-      If ODB_Lang.GetKey.IsOk() Then
+      If ODB_Lang.GetKey.IsOk() Or ODB_Lang.DialogResult <> DialogResult.OK Then
         Exit Do
       Else
         OS_Login = ODB_Lang.GetKey.GetLogin()

@@ -10,8 +10,8 @@ Imports System.Xml
 ''' </summary>
 Public Class LocAudit
     Private i_AuditId As Integer
-    Private s_Query As String
-    Private s_DefaultUrl As String
+    Private s_Query As String = ""
+    Private s_DefaultUrl As String = ""
     Private s_Domain As String
     Private i_MaxMatchPosition As Integer = [Global].i_MaxMatchPosition
 
@@ -73,7 +73,7 @@ Public Class LocAudit
             s_DefaultUrl = is_DefaultUrl
         End If
 
-        If Not Regex.Match( s_DefaultUrl, "^http://" ).Success Then
+        If Not Regex.Match( s_DefaultUrl, "^https?://" ).Success Then
             s_DefaultUrl = "http://" & s_DefaultUrl
         End If
         [Global].OL_Log.Log( " ... Default Url : " & s_DefaultUrl )
@@ -119,8 +119,8 @@ Public Class LocAudit
 
     ''' <summary>
     ''' Tags are matched by name at any depth, and both names of each pair are accepted. When the
-    ''' file is missing, the method returns before resetting the error flag, and query, address and
-    ''' domain stay Nothing.
+    ''' file is missing, the method returns before resetting the error flag; query and address stay
+    ''' "" and domain Nothing.
     ''' </summary>
     Sub New( ByVal iF_Xml As String )
         [Global].OL_Log.Log( "initializing audit from '" & iF_Xml & _
@@ -171,7 +171,7 @@ Public Class LocAudit
                             i_MaxMatchPosition = [Global].i_MaxMatchPosition
                             ' The value is not checked against the allowed set here; Control
                             ' rejects anything outside it.
-                            If Regex.Match( XR_Xml.Value, "\d+" ).Success Then
+                            If Regex.Match( XR_Xml.Value, "^\d+$" ).Success Then
                                 i_MaxMatchPosition = CInt( XR_Xml.Value )
                             End If
                             [Global].OL_Log.Log( " ... MaxMatchPosition = '" & _
@@ -198,6 +198,7 @@ Public Class LocAudit
             i_ErrorId = 10200
             [Global].OL_Log.Log( " ... *** WARNING *** Exception : " & _
                                E_Xcp.ToString() )
+            If XR_Xml IsNot Nothing Then XR_Xml.Close()
             GoTo Lb_Error
         End Try
 

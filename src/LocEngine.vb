@@ -35,8 +35,8 @@ Public Class LocEngine
       i_UrlByPage = CInt(ihs2s_Engine("UrlByPage"))
       b_TotalPageFlag = False
       ' The stored value is text from the file, so the flag is set only when it compares
-      ' numerically equal to 1.
-      If ihs2s_Engine("TotalPageFlag") = 1 Then
+      ' numerically equal to 1; a missing or empty value counts as 0.
+      If Val(ihs2s_Engine("TotalPageFlag")) = 1 Then
          b_TotalPageFlag = True
       End If
       s_EncodingPage = CStr(ihs2s_Engine("EncodingPage"))
@@ -47,7 +47,8 @@ Public Class LocEngine
       s_RegexNoResult = CStr(ihs2s_Engine("RegexNoResult"))
       s_RegexResult = CStr(ihs2s_Engine("RegexResult"))
       s_RegexUrlNext = CStr(ihs2s_Engine("RegexUrlNext"))
-      hs2s_CharSet = CType(ihs2s_Engine("CharSet"), Hashtable)
+      ' An engine file with no Special block has no special characters: an empty table.
+      hs2s_CharSet = If(CType(ihs2s_Engine("CharSet"), Hashtable), New Hashtable())
       hd2s_Chart = New Hashtable()
    End Sub
 
@@ -127,8 +128,7 @@ Public Class LocEngine
       is_Query = EncodeQuery(is_Query, Me.GetEncodingUrl)
 
       Dim s2s_Entry As DictionaryEntry = Nothing
-      ' hs2s_CharSet is Nothing when the engine file has no Special block, and For Each over
-      ' Nothing throws, so this method requires that block.
+      ' hs2s_CharSet is empty when the engine file has no Special block.
       For Each s2s_Entry In Me.hs2s_CharSet
          ' Keys are matched against the query after URL encoding, so they must be written in
          ' encoded form. Each hit is wrapped in "<...>" so that later keys cannot match text that
@@ -234,12 +234,15 @@ Public Class LocEngine
          ' HtmlDecode turns entities such as &amp; in the captured link into plain characters.
          s_UrlNext = HttpUtility.HtmlDecode(s_UrlNext)
          s_UrlNext = LocHttp.RewriteUrl(s_UrlNext)
-         If Regex.IsMatch(s_UrlNext, "^http(:|%3A)//", RegexOptions.IgnoreCase) = False Then
+         If Regex.IsMatch(s_UrlNext, "^https?(:|%3A)//", RegexOptions.IgnoreCase) = False Then
             Dim s_Sep As String = ""
-            ' A "/" is inserted only when neither the base URL nor the link supplies one. For
-            ' example, a base without a trailing slash and "search?p=2" give base + "/search?p=2".
+            ' A "/" is inserted only when neither the base URL nor the link supplies one, and one
+            ' is dropped when both do. For example, a base without a trailing slash and
+            ' "search?p=2" give base + "/search?p=2".
             If Regex.IsMatch(s_UrlNext, "^/") = False And Regex.IsMatch(s_Url, "/$") = False Then
                s_Sep = "/"
+            ElseIf Regex.IsMatch(s_UrlNext, "^/") And Regex.IsMatch(s_Url, "/$") Then
+               s_UrlNext = s_UrlNext.Substring(1)
             End If
             s_UrlNext = s_Url + s_Sep + s_UrlNext
          End If

@@ -115,6 +115,7 @@ Public Class LocHistory
             i_ErrorId = 10200
             [Global].OL_Log.Log( " ... *** WARNING *** Exception : " & _
                                E_Xcp.ToString() )
+            If XR_Xml IsNot Nothing Then XR_Xml.Close()
             GoTo Lb_Error
         End Try
 

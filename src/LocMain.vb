@@ -89,8 +89,8 @@ IHM_RESET:
         '
         Dim s_Url As String
         s_Url = GetAuditRequestUrl()
-        s_Url &= "?out_login=" & OL_Key.GetLogin
-        s_Url &= "&out_password=" & OL_Key.GetPassword
+        s_Url &= "?out_login=" & Uri.EscapeDataString(OL_Key.GetLogin)
+        s_Url &= "&out_password=" & Uri.EscapeDataString(OL_Key.GetPassword)
         '
         Dim iab_Response As Byte()
         Try
@@ -134,8 +134,8 @@ MESSAGE_ERROR:
         '
         Dim s_Url As String
         s_Url = GetAuditEndUrl()
-        s_Url &= "?out_login=" & OL_Key.GetLogin
-        s_Url &= "&out_password=" & OL_Key.GetPassword
+        s_Url &= "?out_login=" & Uri.EscapeDataString(OL_Key.GetLogin)
+        s_Url &= "&out_password=" & Uri.EscapeDataString(OL_Key.GetPassword)
         s_Url &= "&out_audit_id=" & OL_Audit.GetAuditId()
         '
         Dim s_HtmlContent As String = ""

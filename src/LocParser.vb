@@ -123,7 +123,7 @@ Public Class LocParser
     Public Function GetErrorType() As String
         Return s_ErrorType
     End Function
-    Public Function GetTotalResult() As Integer
+    Public Function GetTotalResult() As Long
         Return i_TotalResult
     End Function
     Public Function GetChart() As System.Collections.Hashtable
@@ -626,8 +626,8 @@ MESSAGE_ERROR:
         '
         OL_Log.Log("uploading xml audit results " & is_Url & " ... ")
         '
-        is_Url &= "?out_login=" & OL_Key.GetLogin
-        is_Url &= "&out_password=" & OL_Key.GetPassword
+        is_Url &= "?out_login=" & Uri.EscapeDataString(OL_Key.GetLogin)
+        is_Url &= "&out_password=" & Uri.EscapeDataString(OL_Key.GetPassword)
         is_Url &= "&out_engine=" & GetEngineName()
         is_Url &= "&out_audit_id=" & GetAuditId()
         '
@@ -698,8 +698,8 @@ MESSAGE_ERROR:
         '
         OL_Log.Log("uploading xml audit abort " & is_Url & " ... ")
         '
-        is_Url &= "?out_login=" & OL_Key.GetLogin
-        is_Url &= "&out_password=" & OL_Key.GetPassword
+        is_Url &= "?out_login=" & Uri.EscapeDataString(OL_Key.GetLogin)
+        is_Url &= "&out_password=" & Uri.EscapeDataString(OL_Key.GetPassword)
         is_Url &= "&out_engine=" & GetEngineName()
         is_Url &= "&out_audit_id=" & GetAuditId() & "&out_is_error=" & 1
         '
@@ -779,7 +779,7 @@ MESSAGE_ERROR:
         Dim s_UrlLog As String
         Dim iF_LogCopy As String
         iF_LogCopy = System.Text.RegularExpressions.Regex.Replace(iF_Content, "log$", "error")
-        iF_LogCopy = System.Text.RegularExpressions.Regex.Replace(iF_LogCopy, D_Log, D_Tmp)
+        iF_LogCopy = System.Text.RegularExpressions.Regex.Replace(iF_LogCopy, "^" & System.Text.RegularExpressions.Regex.Escape(D_Log), D_Tmp)
         s_UrlLog = is_Url
         '
         Try
@@ -793,8 +793,8 @@ MESSAGE_ERROR:
             '
         End Try
         '
-        is_Url &= "?out_login=" & OL_Key.GetLogin
-        is_Url &= "&out_password=" & OL_Key.GetPassword
+        is_Url &= "?out_login=" & Uri.EscapeDataString(OL_Key.GetLogin)
+        is_Url &= "&out_password=" & Uri.EscapeDataString(OL_Key.GetPassword)
         is_Url &= "&out_engine=" & GetEngineName()
         is_Url &= "&out_audit_id=" & GetAuditId() & "&out_is_error=" & 1
         is_Url &= "&out_error_code=" & OL_Error.GetErrorCode()
@@ -956,6 +956,7 @@ MESSAGE_ERROR:
             Dim s_HttpProtocolErrorDescription As String
             i_HttpProtocolErrorCode = CType(ex.Response, Net.HttpWebResponse).StatusCode
             s_HttpProtocolErrorDescription = CType(ex.Response, Net.HttpWebResponse).StatusDescription
+            ex.Response.Close()
             OL_Log.Log(" ... *** WARNING *** http get '" & is_Url & "' protocol error '" & i_HttpProtocolErrorCode & "' '" & s_HttpProtocolErrorDescription & "'")
             i_ErrorCode = 31210
             GoTo MESSAGE_ERROR
@@ -1017,6 +1018,7 @@ MESSAGE_ERROR:
                 Dim s_HttpProtocolErrorDescription As String
                 i_HttpProtocolErrorCode = CType(ex.Response, Net.HttpWebResponse).StatusCode
                 s_HttpProtocolErrorDescription = CType(ex.Response, Net.HttpWebResponse).StatusDescription
+                ex.Response.Close()
                 OL_Log.Log(" ... http protocol error '" & i_HttpProtocolErrorCode & "' '" & s_HttpProtocolErrorDescription & "'")
                 i_ErrorCode = 31310
                 GoTo CATCH_GOTO
@@ -1161,6 +1163,8 @@ MESSAGE_ERROR:
         Return True
         '
 MESSAGE_ERROR:
+        ' The failed output or upload has set its own error; that one is kept.
+        If i_ErrorCode = 0 Then i_ErrorCode = OL_Error.GetErrorCode()
         s_ErrorMessage = GetString(Me, i_ErrorCode)
         OL_Error.SetError(True, i_ErrorCode, s_ErrorMessage)
         OL_Log.Log(" +++ aborting engine thread process error")

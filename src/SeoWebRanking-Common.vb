@@ -156,7 +156,7 @@ Public Class LocString
       FileOpen(i_File, iF_File, OpenMode.Input, OpenAccess.Read, OpenShare.Default)
 
       Do
-        Input(i_File, s_HtmlLn)
+        s_HtmlLn = LineInput(i_File)
         is_Content &= s_HtmlLn
         If Not (EOF(i_File)) Then : is_Content &= vbCrLf : End If
       Loop While Not EOF(i_File)
@@ -164,6 +164,7 @@ Public Class LocString
       FileClose(i_File)
     Catch ex As Exception
       [Global].OL_Log.Log("File2String exception : " & ex.ToString())
+      FileClose(i_File)
       Return False
     End Try
 
@@ -218,11 +219,15 @@ Public Class LocHttp
     Catch ex As System.Net.WebException When (ex.Status = WebExceptionStatus.ProtocolError)
       i_HttpStatusCode = CType(ex.Response, HttpWebResponse).StatusCode
       s_HttpStatusDesc = CType(ex.Response, HttpWebResponse).StatusDescription
+      ex.Response.Close()
       [Global].OL_Log.Log(" ... http protocol error '" & i_HttpStatusCode & "' '" & s_HttpStatusDesc & "'")
       Return False
     Catch O_TWebException
       [Global].OL_Log.Log(" ... unknow error WebException '" & O_TWebException.Message & "'")
       Return False
+    Finally
+      ' The response is closed on every path, a failed read included.
+      If O_ABCReader IsNot Nothing Then O_ABCReader.Close()
     End Try
 
     Return True
@@ -234,7 +239,6 @@ Public Class LocHttp
     is_Url = Regex.Replace(is_Url, "%22", """")
     is_Url = Regex.Replace(is_Url, "%23", "#")
     is_Url = Regex.Replace(is_Url, "%24", "$")
-    is_Url = Regex.Replace(is_Url, "%25", "%")
     is_Url = Regex.Replace(is_Url, "%26", "&")
     is_Url = Regex.Replace(is_Url, "%2B", "+")
     is_Url = Regex.Replace(is_Url, "%2E", ".")
@@ -264,6 +268,8 @@ Public Class LocHttp
     is_Url = Regex.Replace(is_Url, "%2C", ",")
     is_Url = Regex.Replace(is_Url, "%2D", "-")
     is_Url = Regex.Replace(is_Url, "%5F", "_")
+    ' "%" is decoded last, so an encoded "%" followed by hex digits is not decoded again.
+    is_Url = Regex.Replace(is_Url, "%25", "%")
 
     is_Url = Regex.Replace(is_Url, "/$", "")
 

@@ -65,10 +65,10 @@ Public Class AuditTests
     O_Dialog.Show()
     Assert.True(O_Dialog.Controls.Contains(Ctl(O_Dialog, "OBt_AllSrc2Dst")) And O_Dialog.Controls.Contains(Ctl(O_Dialog, "OBt_AllDst2Src")))
 
-    ' ">>" checks every source country in turn, and only one stays checked: the last one moves
+    ' ">>" moves every source country, "<<" moves them all back
     Click(O_Dialog, "OBt_AllSrc2Dst")
-    Assert.Equal(2, Node(O_Dialog, "OTV_Dst", "United Kingdom").Nodes.Count)
-    Assert.Null(Node(O_Dialog, "OTV_Src", "United Kingdom"))
+    Assert.Equal({2, 2}, {Node(O_Dialog, "OTV_Dst", "France").Nodes.Count, Node(O_Dialog, "OTV_Dst", "United Kingdom").Nodes.Count})
+    Assert.Equal(0, CType(Ctl(O_Dialog, "OTV_Src"), TreeView).Nodes.Count)
     Click(O_Dialog, "OBt_AllDst2Src")
     Assert.Equal(0, CType(Ctl(O_Dialog, "OTV_Dst"), TreeView).Nodes.Count)
 
@@ -84,6 +84,11 @@ Public Class AuditTests
     Click(O_Dialog, "OBt_Src2Dst")
     Assert.Equal({"seek.fr", "trouve.fr"}, Node(O_Dialog, "OTV_Dst", "France").Nodes.Cast(Of TreeNode).Select(Function(O_Node) O_Node.Text).OrderBy(Function(s) s))
     Assert.Equal(0, Node(O_Dialog, "OTV_Src", "France").Nodes.Count)
+
+    ' OK with a max position that is not a plain number takes the default one
+    Ctl(O_Dialog, "OCB_MaxMatchPosition").Text = "100x"
+    Click(O_Dialog, "OBt_Ok")
+    Assert.Equal(i_MaxMatchPosition, OL_Audit.GetMaxMatchPosition())
     O_Dialog.Dispose()
   End Sub
 

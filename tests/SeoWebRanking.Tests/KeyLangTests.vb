@@ -6,23 +6,28 @@ Public Class KeyLangTests
     Prepare()
   End Sub
 
+  ' A refused key keeps the dialog open with what was typed; Cancel then ends the loop.
   <Fact>
   Public Sub KeyIsRefusedByTheKeyServerAndSavedBehindTheCheck()
     Dim O_Main As IhmMain = NewMain()
     Dim s_Again As String = Nothing
+    Dim b_ShownAgain As Boolean = False
     OnDialog(Of DbKey)(Sub(O_Dialog)
                          Ctl(O_Dialog, "OTb_Login").Text = "user"
                          Ctl(O_Dialog, "OTb_Password").Text = "secret"
                          Click(O_Dialog, "OBt_Ok")
+                         s_Again = Ctl(O_Dialog, "OTb_Login").Text & "/" & Ctl(O_Dialog, "OTb_Password").Text & "/" & O_Dialog.DialogResult.ToString()
+                         Click(O_Dialog, "OBt_Cancel")
                        End Sub)
     OnDialog(Of DbKey)(Sub(O_Dialog)
-                         s_Again = Ctl(O_Dialog, "OTb_Login").Text & "/" & Ctl(O_Dialog, "OTb_Password").Text
+                         b_ShownAgain = True
                          Click(O_Dialog, "OBt_Cancel")
                        End Sub)
     O_Main.OBt_Key_Over()
     Click(O_Main, "OBt_Key")
 
-    Assert.Equal("user/secret", s_Again)
+    Assert.Equal("user/secret/None", s_Again)
+    Assert.False(b_ShownAgain)
     Assert.Equal({"Key error 40150"}, ls_BoxTitle)
     Assert.False(File.Exists(GetAccountFile()))
     Assert.False(Ctl(O_Main, "OPB_Audit").Enabled)
@@ -53,7 +58,7 @@ Public Class KeyLangTests
       ChooseLang(O_Main, "Francais")
       Assert.Equal("Francais", File.ReadAllText(GetLangFile()))
       Assert.Equal("Entrez votre clef", CType(Ctl(O_Main, "OTT_BubbleInfo"), ToolTip).GetToolTip(Ctl(O_Main, "OPB_Key")))
-      Assert.Equal(s_UrlBase & "/browse/tool/change-lang.php?lang=Fr&ref=" & s_Before, Browser(O_Main).LocationURL)
+      Assert.Equal(s_UrlBase & "/browse/tool/change-lang.php?lang=Fr&ref=" & Uri.EscapeDataString(s_Before), Browser(O_Main).LocationURL)
 
       ChooseLang(O_Main, "Nowhere")
       Assert.Equal({"Language error 140210"}, ls_BoxTitle)

@@ -17,7 +17,9 @@ Public Class RuleTests
     i_MaxMatchPosition = 30
     Dim O_BadMax As New LocAudit("seo", "www.rankme.fr", 30, New Hashtable From {{"fr.seek.fr", True}})
     i_MaxMatchPosition = i_Max
+    File.WriteAllText(GetAuditFile(), "<Audit><Url>http://www.rankme.fr</Url><Engine>fr.seek.fr</Engine></Audit>")
     For Each O_Case In {New With {.Audit = Audit(" ", "", "fr.seek.fr", "uk.seek.uk"), .Code = 40100},
+                        New With {.Audit = New LocAudit(GetAuditFile()), .Code = 40100},
                         New With {.Audit = Audit("seo", "", "fr.seek.fr"), .Code = 40110},
                         New With {.Audit = Audit("seo", "www.rankme.xyz", "fr.seek.fr"), .Code = 40120},
                         New With {.Audit = O_BadMax, .Code = 40150},
@@ -30,6 +32,8 @@ Public Class RuleTests
     Assert.True(O_Audit.Control())
     Assert.Equal({"seo tools x", "http://www.rankme.fr", "rankme.fr", "50", "fr"}, {O_Audit.GetQuery().Substring(0, 11), O_Audit.GetDefaultUrl(), O_Audit.GetDomain(), CStr(O_Audit.GetMaxMatchPosition()), O_Audit.GetEngineTld()})
     Assert.Equal(200, O_Audit.GetQuery().Length)
+    O_Audit = Audit("seo", "https://www.rankme.fr", "fr.seek.fr")
+    Assert.Equal({"https://www.rankme.fr", "rankme.fr"}, {O_Audit.GetDefaultUrl(), O_Audit.GetDomain()})
   End Sub
 
   <Fact>
@@ -64,12 +68,21 @@ Public Class RuleTests
     Assert.Equal("http://localhost:18931/trouve/find?q=x&page=2", O_Find.GetUrlNext("<a href=""find?q=x&amp;page=2"">Next page</a>"))
     Assert.Equal("http://localhost:18931/seek/fr?q=x&start=10", O_Seek.GetUrlNext("<a class=""next"" href=""/seek/fr?q=x&amp;start=10"">"))
     Assert.Equal("http://other.fr/p?n=2", O_Seek.GetUrlNext("<a class=""next"" href=""http://other.fr/p?n=2"">"))
+    Assert.Equal("https://other.fr/p?n=2", O_Seek.GetUrlNext("<a class=""next"" href=""https://other.fr/p?n=2"">"))
     Assert.Null(O_Seek.GetUrlNext("<p>last page</p>"))
 
     Dim s_Page As String = "<h3><a href=""/url?u=http%3A%2F%2Fwww.rankme.fr%2Ftools%2F&amp;sig=1""></a></h3><h3><a href=""http://www.b.fr/page&amp;ref=x""></a></h3>"
     Dim hs_Result As Hashtable = O_Find.GetUrlListByPosition(s_Page)
     Assert.Equal({"http://www.rankme.fr/tools/", "http://www.b.fr/page"}, {hs_Result(1), hs_Result(2)})
     Assert.Equal({3, 4}, O_Find.GetUrlListByPosition(s_Page).Keys.Cast(Of Integer).OrderBy(Function(i) i))
+
+    ' An engine file with neither TotalPageFlag nor Special block: no page count, no special characters
+    Dim s_Plain As String = Text.RegularExpressions.Regex.Replace(OL_Crypt.DecryptData(File.ReadAllText("stub/fr.trouve.fr.dat")), "<TotalPageFlag>.*?</TotalPageFlag>|<Special>.*</Special>", "", Text.RegularExpressions.RegexOptions.Singleline)
+    File.WriteAllText("tmp/plain.dat", OL_Crypt.EncryptData(s_Plain))
+    Dim O_Plain As LocEngine = LocEngine.EncryptedFile2Engine("tmp/plain.dat")
+    Assert.Equal(7, O_Plain.GetTotal("<p>Page 1 of 7</p>"))
+    Assert.Equal("http://localhost:18931/trouve/find?q=l%27audit+web%2Dseo&page=1", O_Plain.GetRequest("l'audit web-seo"))
+    O_Plain.Log()
   End Sub
 
   <Fact>
@@ -78,6 +91,14 @@ Public Class RuleTests
     Assert.Equal("rankme.co.uk", LocHttp.ExtractDomainName("www.rankme.co.uk"))
     Assert.Equal("", LocHttp.ExtractDomainName("http://www.rankme.xyz"))
     Assert.Equal("http://a.fr/x-y?z=1&w", LocHttp.RewriteUrl("http://a.fr/x%2Dy%3Fz%3D1%26w/"))
+  End Sub
+
+  <Fact>
+  Public Sub FilesAreReadWholeLineByLine()
+    File.WriteAllText("tmp/lines.txt", "a, ""b"" c" & vbCrLf & "d")
+    Dim s_Content As String = Nothing
+    Assert.True(LocString.File2String("tmp/lines.txt", s_Content))
+    Assert.Equal("a, ""b"" c" & vbCrLf & "d", s_Content)
   End Sub
 
   <Fact>
@@ -108,6 +129,7 @@ Public Class RuleTests
     Dim s_List As String = File.ReadAllText("stub/engine.dat")
     Try
       File.WriteAllText("stub/engine.dat", OL_Crypt.EncryptData("<EngineList><CurrentVersion>100</CurrentVersion><Bomb>7</Bomb>" &
+        "<Engine><Name>xx.other.xx.dat</Name><Date>2026-11-01</Date></Engine>" &
         "<Engine><Name>uk.new.co.uk.dat</Name><Date>2026-11-02</Date></Engine><Engine><Name>uk.new.co.uk.dat</Name><Date>2026-12-03</Date></Engine>" &
         "<Engine><Name>fr.seek.fr.dat</Name><Date>2026-12-01</Date></Engine></EngineList>"))
       Assert.True(EngineListControl())

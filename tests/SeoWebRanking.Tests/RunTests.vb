@@ -10,7 +10,7 @@ Public Class RunTests
   ' one country.
   Private Function StartRun(ByVal is_Query As String) As IhmMain
     Dim O_Main As IhmMain = NewMain()
-    OL_Key = New LocKey("user", "secret")
+    OL_Key = New LocKey("user", "s&cret")
     OL_Audit = New LocAudit(is_Query, "www.rankme.fr", 50, New Hashtable From {{"fr.seek.fr", True}, {"fr.trouve.fr", True}})
     Assert.True(OL_ClassMain.ThreadStart())
     Return O_Main
@@ -35,7 +35,7 @@ Public Class RunTests
     Next
     AssertButtons(O_Main, "Key Audit Start Lang Help About Close")
     Assert.Equal(GetIEAuthenticateUrl(), Browser(O_Main).LocationURL)
-    Assert.Contains("out_domain=rankme.fr&out_tld=fr", Browser(O_Main).Text)
+    Assert.Contains("out_password=s%26cret&out_domain=rankme.fr&out_tld=fr", Browser(O_Main).Text)
     Assert.Empty(Directory.GetFiles("tmp", OL_Audit.GetAuditId() & "___*"))
     O_Main.Dispose()
   End Sub
