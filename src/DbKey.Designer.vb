@@ -70,7 +70,8 @@ Partial Class DbKey
     OBt_Ok.Font = New Font("Tahoma", 8, FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
     OBt_Ok.Location = New Point(CType((i_AnchorLeft + i_LbWidth + i_LbWidthSpace + i_TbWidthSpace + i_TbWidth + i_AnchorRight) / 2 - i_BtWidth - i_BtWidthSpace, Integer), i_AnchorTop + i_LbHeight + i_LbHeightSpace + i_LbHeight + i_LbHeightSpace + i_BtHeightSpace)
     OBt_Ok.Size = New Size(i_BtWidth, i_BtHeight)
-    OBt_Ok.DialogResult = DialogResult.OK
+    ' OBt_Ok_Click sets the dialog's result once the key is checked and saved.
+    OBt_Ok.DialogResult = DialogResult.None
 
     OBt_Cancel.Name = "OBt_Cancel"
     OBt_Cancel.Text = [Global].GetString(Me, "Bt.Cancel")

@@ -45,16 +45,16 @@ Public Class DbKey
   Private Sub OBt_Ok_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OBt_Ok.Click
     [Global].OL_Log.Log(" +---------- Db Key Ok Button Click Beginning ----------+")
     OL_Key = New LocKey(OTb_Login.Text, OTb_Password.Text)
-    ' A refused or unsaved key keeps the dialog open, so the user can correct it or cancel.
+    ' Only a key that passes and is saved closes the dialog with OK; a refused or unsaved one
+    ' keeps it open, so the user can correct it or cancel.
     If (Not OL_Key.Control()) Then
       [Global].MbError(OL_Key, "Control", Nothing, [Global].OL_Error, [Global].OL_Log)
-      Me.DialogResult = DialogResult.None
     ElseIf (Not OL_Key.Key2Xml([Global].GetAccountFile())) Then
       [Global].MbError(OL_Key, "Key2Xml", [Global].GetAccountFile(), [Global].OL_Error, [Global].OL_Log)
-      Me.DialogResult = DialogResult.None
     Else
       [Global].OL_Key = OL_Key
       [Global].OL_IhmMain.IeAuthenticate(Nothing)
+      Me.DialogResult = DialogResult.OK
     End If
     [Global].OL_Log.Log(" +---------- Db Key Ok Button Click End ----------------+")
   End Sub

@@ -6,27 +6,30 @@ Public Class KeyLangTests
     Prepare()
   End Sub
 
-  ' A refused key keeps the dialog open with what was typed; Cancel then ends the loop.
+  ' A refused key keeps the same dialog open with what was typed; Cancel then ends the loop. Each
+  ' answer is queued by the one before it, so it can only meet the dialog that is open after it.
   <Fact>
   Public Sub KeyIsRefusedByTheKeyServerAndSavedBehindTheCheck()
     Dim O_Main As IhmMain = NewMain()
     Dim s_Again As String = Nothing
     Dim b_ShownAgain As Boolean = False
-    OnDialog(Of DbKey)(Sub(O_Dialog)
-                         Ctl(O_Dialog, "OTb_Login").Text = "user"
-                         Ctl(O_Dialog, "OTb_Password").Text = "secret"
-                         Click(O_Dialog, "OBt_Ok")
-                         s_Again = Ctl(O_Dialog, "OTb_Login").Text & "/" & Ctl(O_Dialog, "OTb_Password").Text & "/" & O_Dialog.DialogResult.ToString()
-                         Click(O_Dialog, "OBt_Cancel")
-                       End Sub)
-    OnDialog(Of DbKey)(Sub(O_Dialog)
-                         b_ShownAgain = True
-                         Click(O_Dialog, "OBt_Cancel")
+    OnDialog(Of DbKey)(Sub(O_First)
+                         Ctl(O_First, "OTb_Login").Text = "user"
+                         Ctl(O_First, "OTb_Password").Text = "secret"
+                         Click(O_First, "OBt_Ok")
+                         OnDialog(Of DbKey)(Sub(O_Open)
+                                              s_Again = Ctl(O_Open, "OTb_Login").Text & "/" & Ctl(O_Open, "OTb_Password").Text & "/" & (O_Open Is O_First)
+                                              Click(O_Open, "OBt_Cancel")
+                                              OnDialog(Of DbKey)(Sub(O_Again)
+                                                                   b_ShownAgain = True
+                                                                   Click(O_Again, "OBt_Cancel")
+                                                                 End Sub)
+                                            End Sub)
                        End Sub)
     O_Main.OBt_Key_Over()
     Click(O_Main, "OBt_Key")
 
-    Assert.Equal("user/secret/None", s_Again)
+    Assert.Equal("user/secret/True", s_Again)
     Assert.False(b_ShownAgain)
     Assert.Equal({"Key error 40150"}, ls_BoxTitle)
     Assert.False(File.Exists(GetAccountFile()))
