@@ -1040,8 +1040,9 @@ lb_Error:
     ' Loop on the lang dialog box
     '
     Do
-      ' The dialog itself stays open until the key passes and is saved; Cancel or the close box
-      ' ends the loop, whatever key was typed. Otherwise it shows again from what was typed last.
+      ' The dialog itself stays open until the key passes and is saved, so it comes back here
+      ' with a passed key (OK) or from Cancel or the close box, whatever key was typed: both end
+      ' the loop, and the "try again" branch below is no longer reached.
       ODB_Lang = New DbKey(OS_Login, OS_Password)
       ODB_Lang.ShowDialog(Me)
       ' if parameters are correct
