@@ -385,10 +385,6 @@ Public Class [Global]
 
   Public Shared Function Init() As Boolean
 
-    Dim b_Return As Boolean
-    Dim i_ErrorCode As Integer
-    Dim is_ErrorMsg As String
-
     OL_Log.Log( "initializing global config ... " )
 
     ' Cleared at the start and set again below if any step fails; the failing step has already
@@ -417,8 +413,6 @@ Public Class [Global]
 
     Loop 
 
-    is_ErrorMsg = GetString(OL_None, i_ErrorCode) 
-
     OL_Error.SetErrorFlag( True )
     OL_Log.Log( " +++ initializing global config error" )
     Return( False )
@@ -430,9 +424,6 @@ Public Class [Global]
   '/////////////////////////////////////////////////////////////////////////////////////////
 
   Private Shared Function CleanFS() As Boolean
-
-    Dim i_ErrorCode As Integer
-    Dim is_ErrorMsg As String
 
     OL_Log.Log( "cleaning FS ... " )
 
@@ -449,8 +440,6 @@ Public Class [Global]
   Private Shared Function LangInit() As Boolean
 
     Dim is_LangFile As String
-    Dim is_Lang As String
-    Dim is_ErrorMsg As String
 
     OL_Log.Log( "initializing Language ... " )
 
@@ -463,10 +452,9 @@ Public Class [Global]
     Else
       OL_Log.Log( " ... get language file content" )
 
-      is_Lang = is_LangFile
       ' The whole file content is used as the language name. LangHashBuild reads the same file to
       ' choose the language data file.
-      s_Lang = is_Lang
+      s_Lang = is_LangFile
       OL_Log.Log( " ... Language = '" + s_Lang + "'" )
 
       OL_Log.Log( " +++ initializing Language success" )
@@ -488,10 +476,8 @@ Public Class [Global]
 
     Dim xml As XmlTextReader
 
-    Dim b_Return As Boolean
     Dim is_ConfigFile As String
     Dim is_Config As String
-    Dim is_ErrorMsg As String
 
     OL_Log.Log( "initializing config object ... " )
 
@@ -626,10 +612,8 @@ Public Class [Global]
     Dim is_TldFile As String
     Dim is_Tld As String
     Dim i_ImageIndex As Integer
-    Dim OL_TldItem As LocTldItem
     Dim is_Ident As String
     Dim is_Name As String
-    Dim is_ErrorMsg As String
     
     OL_Log.Log( "initializing tld hash ... " )
 
@@ -665,7 +649,7 @@ Public Class [Global]
                 ' A non-numeric ImageIndex throws and stops with error 130310. Entries added
                 ' before it stay, and this hash is never cleared, so a second call only adds names
                 ' not yet present.
-                i_ImageIndex = xml.Value.ToString
+                i_ImageIndex = xml.Value
 
                 If hs2O_Tld.ContainsKey( is_Name ) = False Then
                   ' An entry is added only when ImageIndex is reached, so Name and Ident must come
@@ -713,14 +697,11 @@ Public Class [Global]
 
     Dim xml As XmlTextReader
 
-    Dim b_Return As Boolean
     Dim is_LangFile As String
     Dim is_Lang As String
     Dim is_LangSource As String
     Dim is_LangDecrypt As String
-    Dim OL_TldItem As LocTldItem
     Dim is_Key As String
-    Dim is_ErrorMsg As String
     
     OL_Log.Log( "initializing lang hash ... " )
 
@@ -923,7 +904,6 @@ Public Class [Global]
 
   Public Shared Function Control() As Boolean
 
-    Dim b_Return As Boolean
     Dim i_ErrorCode As Integer
     Dim is_ErrorMsg As String
 
@@ -1008,7 +988,6 @@ Public Class [Global]
 
   Public Shared Function EngineListControl() As Boolean
 
-    Dim b_Return As Boolean
     Dim i_ErrorCode As Integer
     Dim is_Error As String 
 
@@ -1063,14 +1042,10 @@ Public Class [Global]
 
     Dim xml As XmlTextReader
 
-    Dim b_Return As Boolean
     Dim is_EngineName As String
     Dim is_Tld As String
-    Dim dt_LastUpdate As DateTime
     Dim OL_EngineItem As LocEngineItem
     Dim i_ErrorCode As Integer
-    Dim is_Error As String
-    Dim is_Url As String
 
     OL_Log.Log( "initializing engine file hash ... " )
 
@@ -1161,14 +1136,12 @@ Public Class [Global]
     Dim i_ErrorCode As Integer
     Dim is_Error As String
     Dim is_Source As String
-    Dim is_Page As String
 
     OL_Log.Log( "updating engine list  ... " )
 
     OL_Error.SetErrorFlag( False )
 
     is_Source = ""
-    is_Page = ""
     If LocHttp.HttpGetPage( GetEngineListUrl, is_Source ) = False Then
       i_ErrorCode = 130600
       GoTo Label_Error 
@@ -1212,7 +1185,7 @@ Public Class [Global]
     ' The prefix is the object's ToString text cut at the first comma followed by whitespace; "."
     ' and the key are then appended. For example, a ToString of "SeoWebRanking.LocNone, App" with
     ' error code 130100 gives the key "SeoWebRanking.LocNone.130100".
-    Dim is_KeyParse As String = Regex.Replace( CStr(iO_Object.ToString()), ",\s+.*$" ,"" ) 
+    Dim is_KeyParse As String = Regex.Replace( iO_Object.ToString(), ",\s+.*$" ,"" ) 
 
     is_KeyParse = is_KeyParse + "." + is_Key
 

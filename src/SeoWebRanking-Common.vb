@@ -8,7 +8,6 @@ Imports System.Windows.Forms
 Imports System.Diagnostics
 Imports System.IO.StreamReader
 Imports System.IO.StreamWriter
-Imports SHDocVw
 Public Class LocError
 
   Private b_ErrorFlag As Boolean = False
