@@ -350,11 +350,11 @@ Public Class [Global]
   '/* GetIENewVersionUrl */
   '/////////////////////////////////////////////////////////////////////////////////////////
 
-  Public Shared Function GetIENewVersion() As String
+  Public Shared Function GetIENewVersionUrl() As String
 
     Return ( s_UrlBase + s_UrlNewVersion )
 
-  End Function 'GetIENewVersion
+  End Function 'GetIENewVersionUrl
 
 
   '/////////////////////////////////////////////////////////////////////////////////////////

@@ -327,8 +327,8 @@ Public Class IhmMain
       SoftNullInit()
       MbError(Me, "SoftUpdate.NewVersion", Nothing, OL_Error, OL_Log)
 
-      If Not IeNavigate(GetIENewVersion()) Then
-        MbError(Me, "IeNavigate", GetIENewVersion(), OL_Error, OL_Log)
+      If Not IeNavigate(GetIENewVersionUrl()) Then
+        MbError(Me, "IeNavigate", GetIENewVersionUrl(), OL_Error, OL_Log)
       End If
 
       '''''''''''''''''''''''''

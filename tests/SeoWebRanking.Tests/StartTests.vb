@@ -35,7 +35,7 @@ Public Class StartTests
       Dim O_Main As IhmMain = NewMain()
       Assert.Equal({"New version 30500"}, ls_BoxTitle)
       AssertButtons(O_Main, "Lang Help About Close")
-      Assert.Equal(GetIENewVersion(), Browser(O_Main).LocationURL)
+      Assert.Equal(GetIENewVersionUrl(), Browser(O_Main).LocationURL)
       O_Main.Dispose()
     Finally
       File.WriteAllText("stub/engine.dat", s_List)
