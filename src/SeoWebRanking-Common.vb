@@ -171,18 +171,18 @@ Public Class LocString
   End Function
 
   Public Shared Function StreamReader2String(ByRef iO_StreamReader As StreamReader) As String
-    Dim i_ChAte As Integer
+    Dim i_CharRead As Integer
     Dim abc_Buffer() As Char
     Dim is_HtmlContent As String
 
     is_HtmlContent = ""
 
     ReDim abc_Buffer(256)
-    i_ChAte = iO_StreamReader.Read(abc_Buffer, 0, 256)
+    i_CharRead = iO_StreamReader.Read(abc_Buffer, 0, 256)
 
-    While i_ChAte > 0
-      is_HtmlContent &= New String(abc_Buffer, 0, i_ChAte)
-      i_ChAte = iO_StreamReader.Read(abc_Buffer, 0, 256)
+    While i_CharRead > 0
+      is_HtmlContent &= New String(abc_Buffer, 0, i_CharRead)
+      i_CharRead = iO_StreamReader.Read(abc_Buffer, 0, 256)
     End While
 
     Return is_HtmlContent
@@ -192,7 +192,7 @@ End Class
 Public Class LocHttp
 
   Public Shared Function HttpGetPage(ByVal is_Url As String, ByRef is_HtmlContent As String) As Boolean
-    Dim O_ABCReader As System.Net.HttpWebResponse
+    Dim O_HWResponse As System.Net.HttpWebResponse
     Dim O_HWRQuery As System.Net.HttpWebRequest
     Dim O_StreamHtml As System.IO.Stream
     Dim O_TWebException As System.Net.WebException
@@ -204,14 +204,14 @@ Public Class LocHttp
       O_HWRQuery = System.Net.WebRequest.Create(is_Url)
       O_HWRQuery.Timeout = 30000
 
-      O_ABCReader = O_HWRQuery.GetResponse()
-      O_StreamHtml = O_ABCReader.GetResponseStream()
+      O_HWResponse = O_HWRQuery.GetResponse()
+      O_StreamHtml = O_HWResponse.GetResponseStream()
       O_SRHtml = New StreamReader(O_StreamHtml)
 
       is_HtmlContent = LocString.StreamReader2String(O_SRHtml)
 
       O_SRHtml.Close()
-      O_ABCReader.Close()
+      O_HWResponse.Close()
     Catch ex As System.Net.WebException When (ex.Status = WebExceptionStatus.Timeout)
       [Global].OL_Log.Log(" ... http timeout expired")
       Return False
@@ -226,7 +226,7 @@ Public Class LocHttp
       Return False
     Finally
       ' The response is closed on every path, a failed read included.
-      If O_ABCReader IsNot Nothing Then O_ABCReader.Close()
+      If O_HWResponse IsNot Nothing Then O_HWResponse.Close()
     End Try
 
     Return True
@@ -343,12 +343,12 @@ Public Class LocCrypt
   End Function
 
   Public Function DecryptData(ByVal is_EncryptedData As String) As String
-    Dim O_IcTEncryptor As ICryptoTransform = O_SATDES.CreateDecryptor(O_SATDES.Key, O_SATDES.IV)
+    Dim O_IcTDecryptor As ICryptoTransform = O_SATDES.CreateDecryptor(O_SATDES.Key, O_SATDES.IV)
     Dim abc_EncryptedData() As Byte = System.Convert.FromBase64String(is_EncryptedData)
     Dim O_CSStream As CryptoStream
     Dim O_MSStream As New System.IO.MemoryStream()
 
-    O_CSStream = New CryptoStream(O_MSStream, O_IcTEncryptor, CryptoStreamMode.Write)
+    O_CSStream = New CryptoStream(O_MSStream, O_IcTDecryptor, CryptoStreamMode.Write)
     O_CSStream.Write(abc_EncryptedData, 0, abc_EncryptedData.Length)
     O_CSStream.FlushFinalBlock()
     O_CSStream.Close()
