@@ -217,7 +217,7 @@ Partial Class IhmMain
     '
     Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
     Me.AutoScaleMode = AutoScaleMode.None
-    Me.BackColor = System.Drawing.Color.FromArgb(CType(CType(55, Byte), Integer), CType(CType(120, Byte), Integer), CType(CType(204, Byte), Integer))
+    Me.BackColor = System.Drawing.Color.FromArgb(55, 120, 204)
     Me.ClientSize = New System.Drawing.Size(i_FormWidth, i_FormHeight)
     Me.Icon = New System.Drawing.Icon("img/icon_16x16.ico")
     '

@@ -714,7 +714,7 @@ lb_Error:
       '
 
       ' delete unavailable engine from the audit config
-      Dim OHT_SystemGO As New Hashtable
+      Dim OHT_Unavailable As New Hashtable
       Dim OHE_Audit As DictionaryEntry
       OHE_Audit = Nothing
       ' Unavailable engines are gathered into a second table first. Setting a value in
@@ -722,7 +722,7 @@ lb_Error:
       ' InvalidOperationException.
       For Each OHE_Audit In OL_Audit.GetEngineHash()
         If Not hs2DT_Engine.ContainsKey(OHE_Audit.Key) Then
-          OHT_SystemGO(OHE_Audit.Key) = True
+          OHT_Unavailable(OHE_Audit.Key) = True
           '''''''''''''''''''''''''
           ' LOG
           '''''''''''''''''''''''''
@@ -730,7 +730,7 @@ lb_Error:
         End If
       Next
 
-      For Each OHE_Audit In OHT_SystemGO
+      For Each OHE_Audit In OHT_Unavailable
         ' Engines are switched off by setting them to False, not removed, so the key stays in
         ' the audit config. Each one also raises a separate 40310 warning box.
         OL_Audit.GetEngineHash()(OHE_Audit.Key) = False
@@ -1035,22 +1035,22 @@ lb_Error:
     Dim OS_Login As String = ""
     Dim OS_Password As String = ""
 
-    Dim ODB_Lang As DbKey
+    Dim ODB_Key As DbKey
     '
-    ' Loop on the lang dialog box
+    ' Loop on the key dialog box
     '
     Do
       ' The dialog itself stays open until the key passes and is saved, so it comes back here
       ' with a passed key (OK) or from Cancel or the close box, whatever key was typed: both end
       ' the loop, and the "try again" branch below is no longer reached.
-      ODB_Lang = New DbKey(OS_Login, OS_Password)
-      ODB_Lang.ShowDialog(Me)
+      ODB_Key = New DbKey(OS_Login, OS_Password)
+      ODB_Key.ShowDialog(Me)
       ' if parameters are correct
-      If ODB_Lang.GetKey.IsOk() Or ODB_Lang.DialogResult <> DialogResult.OK Then
+      If ODB_Key.GetKey.IsOk() Or ODB_Key.DialogResult <> DialogResult.OK Then
         Exit Do
       Else
-        OS_Login = ODB_Lang.GetKey.GetLogin()
-        OS_Password = ODB_Lang.GetKey.GetPassword()
+        OS_Login = ODB_Key.GetKey.GetLogin()
+        OS_Password = ODB_Key.GetKey.GetPassword()
         '''''''''''''''''''''''''
         ' LOG
         '''''''''''''''''''''''''
@@ -1059,7 +1059,7 @@ lb_Error:
     Loop
 
     ' ERROR control
-    If ODB_Lang.DialogResult = DialogResult.OK Then
+    If ODB_Key.DialogResult = DialogResult.OK Then
       ' Only the Audit button is switched on here; Start still depends on a valid audit.
       OBt_Audit_Enable()
     End If
