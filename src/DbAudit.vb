@@ -98,11 +98,9 @@ Public Class DbAudit
         Dim iodeCountry As New DictionaryEntry
         For Each iodeCountry In hs2O_Tld
 
-            ' -4- Get the related country image index, name and ident
+            ' -4- Get the related country image index and ident
             Dim ii_CountryImageIndex As Integer
             ii_CountryImageIndex = hs2O_Tld.Item(iodeCountry.Key).GetImageIndex
-            Dim is_CountryName As String
-            is_CountryName = hs2O_Tld.Item(iodeCountry.Key).GetName
             Dim is_CountryIdent As String
             ' Country nodes carry the ident as text. Engines are matched to it through GetCountry,
             ' and OBt_Ok_Click looks it up in hs2s_Country2Tld.
@@ -118,76 +116,76 @@ Public Class DbAudit
             ' -6- Initialize the engines list
             ' -- <Available src node>
             ' -- <Available dst node> 
-            Dim filldSrcCountryNode As New TreeNode( _
+            Dim iotnSrcCountryNode As New TreeNode( _
                 is_CountryIdent, _
                 ii_CountryImageIndex, _
                 ii_CountryImageIndex)
 
             ' A TreeNode can belong to only one tree, so each side gets its own country node.
-            Dim filldDstCountryNode As New TreeNode( _
+            Dim iotnDstCountryNode As New TreeNode( _
                 is_CountryIdent, _
                 ii_CountryImageIndex, _
                 ii_CountryImageIndex)
 
             ' check
-            filldSrcCountryNode.Checked = True
+            iotnSrcCountryNode.Checked = True
 
             ' -7- Search each engine that is found in the current search 
             ' that have the same country as the current country
-            Dim iioMatchingEngine As New DictionaryEntry
-            For Each iioMatchingEngine In iohsScannedEngine
+            Dim iodeMatchingEngine As New DictionaryEntry
+            For Each iodeMatchingEngine In iohsScannedEngine
 
                 ' -8- Test if it's the engine we are searching for 
                 ' i.e the scanned engine in the current country
-                If CStr(iioMatchingEngine.Value) = is_CountryIdent Then
+                If CStr(iodeMatchingEngine.Value) = is_CountryIdent Then
 
                     ' create a node with the current search engine
-                    Dim iiotnEngine As New TreeNode( _
-                        CStr(iioMatchingEngine.Key), _
+                    Dim iotnEngine As New TreeNode( _
+                        CStr(iodeMatchingEngine.Key), _
                         ii_CountryImageIndex, _
                         ii_CountryImageIndex)
 
                     ' An engine missing from the audit's hash gives Nothing, which converts to
                     ' False, so it goes to the source tree.
-                    iiotnEngine.Checked = CType(OL_Audit.GetEngineHash().Item(iioMatchingEngine.Key), Boolean)
+                    iotnEngine.Checked = CType(OL_Audit.GetEngineHash().Item(iodeMatchingEngine.Key), Boolean)
 
-                    iiotnEngine.Text = Regex.Replace(iiotnEngine.Text, "^.+?\.", "")
+                    iotnEngine.Text = Regex.Replace(iotnEngine.Text, "^.+?\.", "")
 
-                    If Not iiotnEngine.Checked Then
+                    If Not iotnEngine.Checked Then
                         ' Specify that current country has a search engine node to be displayed in source tree
                         ib_SrcHasNode = True
 
                         ' Uncheck search engine parent in source
-                        filldSrcCountryNode.Checked = False
+                        iotnSrcCountryNode.Checked = False
 
                         ' Add search engine node to its source country tree node
-                        filldSrcCountryNode.Nodes.Add(iiotnEngine)
+                        iotnSrcCountryNode.Nodes.Add(iotnEngine)
 
                     Else
                         ' Specify that current country has a search engine node to be displayed  in destination tree 
                         ib_DstHasNode = True
 
                         ' Uncheck search engine
-                        iiotnEngine.Checked = False
+                        iotnEngine.Checked = False
                         ' Destination checkboxes start cleared, so nothing moves back until the
                         ' user checks it.
-                        filldDstCountryNode.Checked = False
+                        iotnDstCountryNode.Checked = False
 
                         ' Add search engine node to its destination country tree node
-                        filldDstCountryNode.Nodes.Add(iiotnEngine)
+                        iotnDstCountryNode.Nodes.Add(iotnEngine)
                     End If
                 End If
             Next
 
             ' A country with no engine on one side is left out of that tree.
             If ib_SrcHasNode Then
-                OTV_Src.Nodes.Add(filldSrcCountryNode)
+                OTV_Src.Nodes.Add(iotnSrcCountryNode)
             End If
             If ib_DstHasNode Then
-                filldDstCountryNode.Expand()
+                iotnDstCountryNode.Expand()
 
                 ' Add the dst country node
-                OTV_Dst.Nodes.Add(filldDstCountryNode)
+                OTV_Dst.Nodes.Add(iotnDstCountryNode)
             End If
 
         Next
@@ -379,7 +377,7 @@ Public Class DbAudit
         '   Dst country node with the same name, or into a clone of their country node
         ' Finally all nodes of both tree views are unchecked
 
-        Dim iohsTn2Add_Src As New Hashtable
+        Dim iohsTn2Remove_Src As New Hashtable
         ' Key: a checked Src root with no Dst root of the same text. Value: the Dst count when it
         ' was found.
         Dim iohsTn2Add_Dst As New Hashtable
@@ -415,7 +413,7 @@ Public Class DbAudit
                 ' *** Add checked node to Dst *** 
                 ' ********************************
                 ' Keep the node to remove it from Src
-                iohsTn2Add_Src.Add(iotnSrc, True)
+                iohsTn2Remove_Src.Add(iotnSrc, True)
 
                 ' Does the Dst tree have an identic node ? 
                 If ib_DstHasNode Then
@@ -437,14 +435,14 @@ Public Class DbAudit
 
                     ' Remove child from src
                     Dim iodeTn2Remove_SrcChildChecked As New DictionaryEntry
-                    For Each iodeTn2Remove_SrcChildChecked In iohsTn2Add_SrcChildChecked
+                    For Each iodeTn2Remove_SrcChildChecked In iohsTn2Remove_SrcChildChecked
                         ' A node must leave its Src parent before it is inserted elsewhere,
                         ' because inserting a node that is still in a tree throws.
                         iotnSrc.Nodes.Remove(CType(iodeTn2Remove_SrcChildChecked.Key, TreeNode))
                     Next
 
                     Dim iodeTn2Add_SrcChildChecked As New DictionaryEntry
-                    For Each iodeTn2Add_SrcChildChecked In iohsTn2Remove_SrcChildChecked
+                    For Each iodeTn2Add_SrcChildChecked In iohsTn2Add_SrcChildChecked
 
                         ' Add Src child to Dst
                         iotnDst.Nodes.Insert(iotnDst.Nodes.Count, iodeTn2Add_SrcChildChecked.Key)
@@ -473,7 +471,7 @@ Public Class DbAudit
 
                 ' Search if there are some checked child
                 Dim iohsSrcChildChecked As New Hashtable
-                Dim iohsTn2Add_DstChildUnChecked As New Hashtable
+                Dim iohsTn2Remove_DstChildUnChecked As New Hashtable
                 Dim iotnSrcChildChecked As TreeNode
                 For Each iotnSrcChildChecked In iotnSrc.Nodes
                     If iotnSrcChildChecked.Checked Then
@@ -487,54 +485,54 @@ Public Class DbAudit
                     ' Yes, moving is possible for all checked child
 
                     ' destination container
-                    Dim opTn_DstRootContainer As TreeNode
+                    Dim iotnDstRootContainer As TreeNode
 
                     ' The Dst country already exists, so checked children are detached from Src
                     ' and appended to it.
                     If ib_DstHasNode Then
                         ' yes
-                        Dim iohsTn2SafeRemove_SrcChildChecked As New Hashtable
-                        Dim iohsTn2UnsafeRemove_SrcChildChecked As New Hashtable
+                        Dim iohsTn2Remove_SrcChildChecked As New Hashtable
+                        Dim iohsTn2Add_SrcChildChecked As New Hashtable
 
-                        opTn_DstRootContainer = iotnDst
+                        iotnDstRootContainer = iotnDst
 
-                        Dim iotnDstChildChecked As TreeNode
-                        For Each iotnDstChildChecked In iotnSrc.Nodes
-                            If iotnDstChildChecked.Checked Then
-                                iohsTn2SafeRemove_SrcChildChecked.Add(iotnDstChildChecked, True)
-                                iohsTn2UnsafeRemove_SrcChildChecked.Add(iotnDstChildChecked, True)
+                        Dim iotnSrcChild As TreeNode
+                        For Each iotnSrcChild In iotnSrc.Nodes
+                            If iotnSrcChild.Checked Then
+                                iohsTn2Remove_SrcChildChecked.Add(iotnSrcChild, True)
+                                iohsTn2Add_SrcChildChecked.Add(iotnSrcChild, True)
                             End If
                         Next
 
                         ' Remove child node
-                        Dim iodeTn2SafeRemove_SrcChildChecked As DictionaryEntry
-                        Dim iodeTn2UnsafeRemove_SrcChildChecked As DictionaryEntry
-                        For Each iodeTn2SafeRemove_SrcChildChecked In iohsTn2SafeRemove_SrcChildChecked
-                            iotnSrc.Nodes.Remove(CType(iodeTn2SafeRemove_SrcChildChecked.Key, TreeNode))
+                        Dim iodeTn2Remove_SrcChildChecked As DictionaryEntry
+                        Dim iodeTn2Add_SrcChildChecked As DictionaryEntry
+                        For Each iodeTn2Remove_SrcChildChecked In iohsTn2Remove_SrcChildChecked
+                            iotnSrc.Nodes.Remove(CType(iodeTn2Remove_SrcChildChecked.Key, TreeNode))
                         Next
 
-                        For Each iodeTn2UnsafeRemove_SrcChildChecked In iohsTn2UnsafeRemove_SrcChildChecked
+                        For Each iodeTn2Add_SrcChildChecked In iohsTn2Add_SrcChildChecked
 
                             ' Insert new node
-                            opTn_DstRootContainer.Nodes.Insert(opTn_DstRootContainer.Nodes.Count, _
-                                iodeTn2UnsafeRemove_SrcChildChecked.Key)
+                            iotnDstRootContainer.Nodes.Insert(iotnDstRootContainer.Nodes.Count, _
+                                iodeTn2Add_SrcChildChecked.Key)
 
                         Next
 
                     Else
                         ' No, Dst hasn't a Src node
 
-                        ' 1.2. Clone it
-                        opTn_DstRootContainer = CType(iotnSrc.Clone(), TreeNode)
+                        ' Clone it
+                        iotnDstRootContainer = CType(iotnSrc.Clone(), TreeNode)
 
 
-                        Dim iotnSrcChildUnChecked As TreeNode
+                        Dim iotnDstChildUnChecked As TreeNode
                         ' The clone copies all children with their check state. Unchecked copies
                         ' are dropped from the clone and checked originals are removed from Src,
                         ' so each engine ends up on one side only.
-                        For Each iotnSrcChildUnChecked In opTn_DstRootContainer.Nodes
-                            If Not iotnSrcChildUnChecked.Checked Then
-                                iohsTn2Add_DstChildUnChecked.Add(iotnSrcChildUnChecked, True)
+                        For Each iotnDstChildUnChecked In iotnDstRootContainer.Nodes
+                            If Not iotnDstChildUnChecked.Checked Then
+                                iohsTn2Remove_DstChildUnChecked.Add(iotnDstChildUnChecked, True)
                             End If
                         Next
 
@@ -546,21 +544,21 @@ Public Class DbAudit
                             iotnSrc.Nodes.Remove(CType(iodeSrcChildChecked.Key, TreeNode))
                         Next
 
-                        Dim iodeTn2Add_DstChildUnChecked As DictionaryEntry
-                        For Each iodeTn2Add_DstChildUnChecked In iohsTn2Add_DstChildUnChecked
+                        Dim iodeTn2Remove_DstChildUnChecked As DictionaryEntry
+                        For Each iodeTn2Remove_DstChildUnChecked In iohsTn2Remove_DstChildUnChecked
 
                             ' Do not let Dst cloned src leaf to be freshly copied from Src
                             ' they'll be kept ENTIRELY in source 
-                            opTn_DstRootContainer.Nodes.Remove(CType(iodeTn2Add_DstChildUnChecked.Key, TreeNode))
+                            iotnDstRootContainer.Nodes.Remove(CType(iodeTn2Remove_DstChildUnChecked.Key, TreeNode))
 
                         Next
 
                         ' Add clone to Dst container
-                        iOTV_Dst.Nodes.Insert(iOTV_Dst.Nodes.Count, opTn_DstRootContainer)
+                        iOTV_Dst.Nodes.Insert(iOTV_Dst.Nodes.Count, iotnDstRootContainer)
                     End If
 
                     ' Expand destination container
-                    opTn_DstRootContainer.Expand()
+                    iotnDstRootContainer.Expand()
 
                 End If
 
@@ -572,7 +570,7 @@ Public Class DbAudit
         Dim iodeTn2Remove_Src As New DictionaryEntry
         ' Checked roots leave Src only now, after their children have been moved or they have been
         ' queued whole for Dst.
-        For Each iodeTn2Remove_Src In iohsTn2Add_Src
+        For Each iodeTn2Remove_Src In iohsTn2Remove_Src
             iOTV_Src.Nodes.Remove(CType(iodeTn2Remove_Src.Key, TreeNode))
         Next
 
