@@ -106,13 +106,13 @@ IHM_RESET:
         '
         ' audit id given by the server
         '
-        Dim SR_HttpOut As Match
-        SR_HttpOut = Regex.Match(System.Text.Encoding.ASCII.GetString(iab_Response), "___AuditId=(\d+)___", RegexOptions.IgnoreCase)
-        If Not SR_HttpOut.Success Then
+        Dim MT_HttpOut As Match
+        MT_HttpOut = Regex.Match(System.Text.Encoding.ASCII.GetString(iab_Response), "___AuditId=(\d+)___", RegexOptions.IgnoreCase)
+        If Not MT_HttpOut.Success Then
             i_ErrorCode = 20120
             GoTo MESSAGE_ERROR
         End If
-        OL_Audit.SetAuditId(SR_HttpOut.Groups.Item(1).Value)
+        OL_Audit.SetAuditId(MT_HttpOut.Groups.Item(1).Value)
         '
         OL_Log.Log(" +++ requesting audit " & OL_Audit.GetAuditId() & " success")
         Return True

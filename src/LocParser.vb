@@ -64,27 +64,27 @@ Public Class LocParser
         '
         '
         '
-        Dim handler_FileName As String
-        handler_FileName = i_AuditId & "_:_"
-        handler_FileName &= is_EngineName & "_:_"
-        handler_FileName &= s_Domain & "_:_"
-        handler_FileName &= s_Query
+        Dim s_FileName As String
+        s_FileName = i_AuditId & "_:_"
+        s_FileName &= is_EngineName & "_:_"
+        s_FileName &= s_Domain & "_:_"
+        s_FileName &= s_Query
         ' filename invalid char '\/:*?"<>|'
-        handler_FileName = System.Text.RegularExpressions.Regex.Replace(handler_FileName, System.Text.RegularExpressions.Regex.Escape("\") & "+", "_")
-        handler_FileName = System.Text.RegularExpressions.Regex.Replace(handler_FileName, System.Text.RegularExpressions.Regex.Escape("/") & "+", "_")
-        handler_FileName = System.Text.RegularExpressions.Regex.Replace(handler_FileName, System.Text.RegularExpressions.Regex.Escape(":") & "+", "_")
-        handler_FileName = System.Text.RegularExpressions.Regex.Replace(handler_FileName, System.Text.RegularExpressions.Regex.Escape("*") & "+", "_")
-        handler_FileName = System.Text.RegularExpressions.Regex.Replace(handler_FileName, System.Text.RegularExpressions.Regex.Escape("?") & "+", "_")
-        handler_FileName = System.Text.RegularExpressions.Regex.Replace(handler_FileName, System.Text.RegularExpressions.Regex.Escape("""") & "+", "_")
-        handler_FileName = System.Text.RegularExpressions.Regex.Replace(handler_FileName, System.Text.RegularExpressions.Regex.Escape("<") & "+", "_")
-        handler_FileName = System.Text.RegularExpressions.Regex.Replace(handler_FileName, System.Text.RegularExpressions.Regex.Escape(">") & "+", "_")
-        handler_FileName = System.Text.RegularExpressions.Regex.Replace(handler_FileName, System.Text.RegularExpressions.Regex.Escape("|") & "+", "_")
-        handler_FileName = System.Text.RegularExpressions.Regex.Replace(handler_FileName, "\s+", "_")
+        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("\") & "+", "_")
+        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("/") & "+", "_")
+        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape(":") & "+", "_")
+        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("*") & "+", "_")
+        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("?") & "+", "_")
+        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("""") & "+", "_")
+        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("<") & "+", "_")
+        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape(">") & "+", "_")
+        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("|") & "+", "_")
+        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, "\s+", "_")
         '
         F_EngineConfig = D_Data & "/" & is_EngineName & ".dat"
-        F_Xml = D_Tmp & "/" & handler_FileName & ".xml"
-        F_Log = D_Log & "/" & handler_FileName & ".log"
-        F_LogError = D_Tmp & "/" & handler_FileName & ".error"
+        F_Xml = D_Tmp & "/" & s_FileName & ".xml"
+        F_Log = D_Log & "/" & s_FileName & ".log"
+        F_LogError = D_Tmp & "/" & s_FileName & ".error"
         '
         '
         b_FlagEngineBuild = ihs2DT_Engine.Item("EngineUpdate")
@@ -269,7 +269,7 @@ MESSAGE_ERROR:
         '
         '
         Dim s_HtmlContent As String
-        Dim S_HtmlContentPrevious As String
+        Dim s_UrlPrevious As String
         Dim i_Page As Integer
         Dim i_ChartCount As Integer
         Dim b_DomainMatch As Boolean
@@ -278,13 +278,13 @@ MESSAGE_ERROR:
         '
         s_HtmlContent = ""
         b_DomainMatch = False
-        S_HtmlContentPrevious = ""
+        s_UrlPrevious = ""
         Dim s_Url As String
         s_Url = OL_Engine.GetRequest(System.Text.RegularExpressions.Regex.Replace(s_Query, "^([^,]+).*", "$1"))
-        Do While s_Url <> "" And s_Url <> S_HtmlContentPrevious And i_ChartCount < i_MaxMatchPosition
+        Do While s_Url <> "" And s_Url <> s_UrlPrevious And i_ChartCount < i_MaxMatchPosition
             '
             i_Page += 1
-            S_HtmlContentPrevious = s_Url
+            s_UrlPrevious = s_Url
             '
             If Not HttpGetChart(s_Url, s_HtmlContent) Then
                 i_ErrorCode = 30300
@@ -445,7 +445,7 @@ MESSAGE_ERROR:
 
         '
     End Function
-    Private Function _XmlAuditResultOutput() As Boolean
+    Private Function TxtAuditResultOutput() As Boolean
         '
         OL_Error.SetErrorFlag(False)
         OL_Log.Log("building txt result output file ... ")
@@ -555,7 +555,7 @@ MESSAGE_ERROR:
             OL_Log.Log(" ... *** WARNING *** Exception : " & ex.ToString)
             xws.Close()
             sw.Close()
-            Return _XmlAuditResultOutput()
+            Return TxtAuditResultOutput()
             '
         Finally
             '
@@ -938,12 +938,10 @@ MESSAGE_ERROR:
             objHttpRequest.Timeout = 30000
             Dim objHttpResponse As Net.HttpWebResponse
             objHttpResponse = objHttpRequest.GetResponse
-            Dim sm_ApiData As System.IO.Stream
-            sm_ApiData = objHttpResponse.GetResponseStream
-            Dim enc_Iso88591 As System.Text.Encoding
-            enc_Iso88591 = System.Text.Encoding.UTF8
+            Dim sm_ResponseData As System.IO.Stream
+            sm_ResponseData = objHttpResponse.GetResponseStream
             Dim cr_Reader As System.IO.StreamReader
-            cr_Reader = New IO.StreamReader(sm_ApiData, enc_Iso88591)
+            cr_Reader = New IO.StreamReader(sm_ResponseData, System.Text.Encoding.UTF8)
             is_HtmlContent = LocString.StreamReader2String(cr_Reader)
             cr_Reader.Close()
             objHttpResponse.Close()
@@ -994,20 +992,18 @@ MESSAGE_ERROR:
             '
             Try
                 '
-                Dim hr As System.Net.HttpWebRequest
-                hr = Net.HttpWebRequest.Create(is_Url)
-                hr.Timeout = 10000
-                Dim hre As Net.HttpWebResponse
-                hre = hr.GetResponse
-                Dim sm As System.IO.Stream
-                sm = hre.GetResponseStream
-                Dim e As System.Text.Encoding
-                e = System.Text.Encoding.GetEncoding(OL_Engine.GetEncodingPage)
-                Dim cr As System.IO.StreamReader
-                cr = New IO.StreamReader(sm, e)
-                is_HtmlContent = LocString.StreamReader2String(cr)
-                cr.Close()
-                hre.Close()
+                Dim objHttpRequest As System.Net.HttpWebRequest
+                objHttpRequest = Net.HttpWebRequest.Create(is_Url)
+                objHttpRequest.Timeout = 10000
+                Dim objHttpResponse As Net.HttpWebResponse
+                objHttpResponse = objHttpRequest.GetResponse
+                Dim sm_ResponseData As System.IO.Stream
+                sm_ResponseData = objHttpResponse.GetResponseStream
+                Dim cr_Reader As System.IO.StreamReader
+                cr_Reader = New IO.StreamReader(sm_ResponseData, System.Text.Encoding.GetEncoding(OL_Engine.GetEncodingPage))
+                is_HtmlContent = LocString.StreamReader2String(cr_Reader)
+                cr_Reader.Close()
+                objHttpResponse.Close()
                 '
             Catch ex As System.Net.WebException When ex.Status = Net.WebExceptionStatus.Timeout
                 i_ErrorCode = 31300
@@ -1067,16 +1063,16 @@ MESSAGE_ERROR:
         OL_Log.Log(" ... " & s_HtmlContent)
         OL_Log.Log(" ... ======================")
         '
-        Dim SR_HttpOut As System.Text.RegularExpressions.Match
+        Dim MT_HttpOut As System.Text.RegularExpressions.Match
         Dim r_Regex As System.Text.RegularExpressions.Regex
         r_Regex = New System.Text.RegularExpressions.Regex("___AuditId=(\d+)___", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-        SR_HttpOut = r_Regex.Match(s_HtmlContent)
+        MT_HttpOut = r_Regex.Match(s_HtmlContent)
         '
-        If Not SR_HttpOut.Success Then
+        If Not MT_HttpOut.Success Then
             i_ErrorCode = 31600
             GoTo MESSAGE_ERROR
-        ElseIf SR_HttpOut.Groups.Item(1).Value <> i_AuditId Then
-            OL_Log.Log(" ... matched '" & SR_HttpOut.Groups.Item(1).Value & "'")
+        ElseIf MT_HttpOut.Groups.Item(1).Value <> i_AuditId Then
+            OL_Log.Log(" ... matched '" & MT_HttpOut.Groups.Item(1).Value & "'")
             OL_Log.Log(" ... AuditId '" & i_AuditId & "'")
             i_ErrorCode = 31610
             GoTo MESSAGE_ERROR
