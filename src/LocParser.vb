@@ -48,10 +48,10 @@ Public Class LocParser
         ' get '' multi-query keyword then replace
         ' strip optional '' " "
         '
-        s_Query = System.Text.RegularExpressions.Regex.Replace(s_Query, "^([^,]+).*", "$1")
+        s_Query = Regex.Replace(s_Query, "^([^,]+).*", "$1")
         ' strip ''
         '
-        s_Query = System.Text.RegularExpressions.Regex.Replace(s_Query, "^\s*(.+?)\s*$", "$1")
+        s_Query = Regex.Replace(s_Query, "^\s*(.+?)\s*$", "$1")
         '
         i_MaxMatchPosition = OL_Audit.GetMaxMatchPosition
         s_Domain = OL_Audit.GetDomain
@@ -70,18 +70,18 @@ Public Class LocParser
         s_FileName &= s_Domain & "_:_"
         s_FileName &= s_Query
         ' filename invalid char '\/:*?"<>|'
-        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("\") & "+", "_")
-        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("/") & "+", "_")
-        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape(":") & "+", "_")
-        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("*") & "+", "_")
-        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("?") & "+", "_")
-        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("""") & "+", "_")
-        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("<") & "+", "_")
-        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape(">") & "+", "_")
-        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, System.Text.RegularExpressions.Regex.Escape("|") & "+", "_")
-        s_FileName = System.Text.RegularExpressions.Regex.Replace(s_FileName, "\s+", "_")
+        s_FileName = Regex.Replace(s_FileName, Regex.Escape("\") & "+", "_")
+        s_FileName = Regex.Replace(s_FileName, Regex.Escape("/") & "+", "_")
+        s_FileName = Regex.Replace(s_FileName, Regex.Escape(":") & "+", "_")
+        s_FileName = Regex.Replace(s_FileName, Regex.Escape("*") & "+", "_")
+        s_FileName = Regex.Replace(s_FileName, Regex.Escape("?") & "+", "_")
+        s_FileName = Regex.Replace(s_FileName, Regex.Escape("""") & "+", "_")
+        s_FileName = Regex.Replace(s_FileName, Regex.Escape("<") & "+", "_")
+        s_FileName = Regex.Replace(s_FileName, Regex.Escape(">") & "+", "_")
+        s_FileName = Regex.Replace(s_FileName, Regex.Escape("|") & "+", "_")
+        s_FileName = Regex.Replace(s_FileName, "\s+", "_")
         '
-        F_EngineConfig = D_Data & "/" & is_EngineName & ".dat"
+        F_EngineConfig = GetEngineFile(is_EngineName)
         F_Xml = D_Tmp & "/" & s_FileName & ".xml"
         F_Log = D_Log & "/" & s_FileName & ".log"
         F_LogError = D_Tmp & "/" & s_FileName & ".error"
@@ -280,7 +280,7 @@ MESSAGE_ERROR:
         b_DomainMatch = False
         s_UrlPrevious = ""
         Dim s_Url As String
-        s_Url = OL_Engine.GetRequest(System.Text.RegularExpressions.Regex.Replace(s_Query, "^([^,]+).*", "$1"))
+        s_Url = OL_Engine.GetRequest(Regex.Replace(s_Query, "^([^,]+).*", "$1"))
         Do While s_Url <> "" And s_Url <> s_UrlPrevious And i_ChartCount < i_MaxMatchPosition
             '
             i_Page += 1
@@ -332,7 +332,7 @@ MESSAGE_ERROR:
                 ' target domain match
                 '
                 Dim s_Escape As String
-                s_Escape = System.Text.RegularExpressions.Regex.Escape(s_Domain)
+                s_Escape = Regex.Escape(s_Domain)
                 If Regex.Match(hd2s_Chart.Item(hde_DictionaryEntry.Key), s_Escape).Success Then
                     OL_Log.Log(" ... '" & s_Domain & "' domain matched in chart !!!")
                     b_DomainMatch = True
@@ -467,7 +467,7 @@ MESSAGE_ERROR:
         '
         Dim hde_DictionaryEntry As DictionaryEntry
         For Each hde_DictionaryEntry In hd2s_Chart
-            If (hde_DictionaryEntry.Key <= i_MaxMatchPosition) Or Regex.Match(hde_DictionaryEntry.Value, System.Text.RegularExpressions.Regex.Escape(s_Domain)).Success Then
+            If (hde_DictionaryEntry.Key <= i_MaxMatchPosition) Or Regex.Match(hde_DictionaryEntry.Value, Regex.Escape(s_Domain)).Success Then
                 s_Content &= hde_DictionaryEntry.Key & vbTab
                 If Regex.Match(hde_DictionaryEntry.Value, "https?://").Success Then
                     s_Content &= hde_DictionaryEntry.Value & vbCrLf
@@ -530,7 +530,7 @@ MESSAGE_ERROR:
             '
             Dim hde_DictionaryEntry As DictionaryEntry
             For Each hde_DictionaryEntry In hd2s_Chart
-                If (hde_DictionaryEntry.Key <= i_MaxMatchPosition) Or Regex.Match(hde_DictionaryEntry.Value, System.Text.RegularExpressions.Regex.Escape(s_Domain)).Success Then
+                If (hde_DictionaryEntry.Key <= i_MaxMatchPosition) Or Regex.Match(hde_DictionaryEntry.Value, Regex.Escape(s_Domain)).Success Then
                     '
                     xws.WriteStartElement("Item", Nothing)
                     xws.WriteElementString("Position", hde_DictionaryEntry.Key)
@@ -778,8 +778,8 @@ MESSAGE_ERROR:
         Dim s_ErrorMessage As String
         Dim s_UrlLog As String
         Dim iF_LogCopy As String
-        iF_LogCopy = System.Text.RegularExpressions.Regex.Replace(iF_Content, "log$", "error")
-        iF_LogCopy = System.Text.RegularExpressions.Regex.Replace(iF_LogCopy, "^" & System.Text.RegularExpressions.Regex.Escape(D_Log), D_Tmp)
+        iF_LogCopy = Regex.Replace(iF_Content, "log$", "error")
+        iF_LogCopy = Regex.Replace(iF_LogCopy, "^" & Regex.Escape(D_Log), D_Tmp)
         s_UrlLog = is_Url
         '
         Try
@@ -1063,9 +1063,9 @@ MESSAGE_ERROR:
         OL_Log.Log(" ... " & s_HtmlContent)
         OL_Log.Log(" ... ======================")
         '
-        Dim MT_HttpOut As System.Text.RegularExpressions.Match
-        Dim r_Regex As System.Text.RegularExpressions.Regex
-        r_Regex = New System.Text.RegularExpressions.Regex("___AuditId=(\d+)___", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        Dim MT_HttpOut As Match
+        Dim r_Regex As Regex
+        r_Regex = New Regex("___AuditId=(\d+)___", RegexOptions.IgnoreCase)
         MT_HttpOut = r_Regex.Match(s_HtmlContent)
         '
         If Not MT_HttpOut.Success Then
