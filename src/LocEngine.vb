@@ -54,10 +54,10 @@ Public Class LocEngine
 
    Public Shared Function EncryptedFile2Engine(ByVal iF_EngineConfig As String) As LocEngine
       Dim hs2s_Engine As New Hashtable()
-      Dim s_Html As String = ""
+      Dim s_EncryptedEngineConfig As String = ""
       Dim s_EngineConfig As String = ""
-      If LocString.File2String(iF_EngineConfig, s_Html) = True Then
-         s_EngineConfig = OL_Crypt.DecryptData(s_Html)
+      If LocString.File2String(iF_EngineConfig, s_EncryptedEngineConfig) = True Then
+         s_EngineConfig = OL_Crypt.DecryptData(s_EncryptedEngineConfig)
 
          ' The greedy, Singleline match spans from the first <Engine> to the last </Engine>. The
          ' other tags use lazy matches without Singleline, so each value must sit on one line, and
@@ -68,10 +68,8 @@ Public Class LocEngine
             hs2s_Engine.Add("Name", Regex.Match(s_Engine, "<Name>(.+?)</Name>", RegexOptions.IgnoreCase).Groups(1).Value)
             hs2s_Engine.Add("Lang", Regex.Match(s_Engine, "<Lang>(.+?)</Lang>", RegexOptions.IgnoreCase).Groups(1).Value)
             hs2s_Engine.Add("Url", Regex.Match(s_Engine, "<Url>(.+?)</Url>", RegexOptions.IgnoreCase).Groups(1).Value)
-            Dim s_EncodingUrl As String = Regex.Match(s_Engine, "<EncodingUrl>(.+?)</EncodingUrl>", RegexOptions.IgnoreCase).Groups(1).Value
-            hs2s_Engine.Add("EncodingUrl", s_EncodingUrl)
-            Dim s_EncodingPage As String = Regex.Match(s_Engine, "<EncodingPage>(.+?)</EncodingPage>", RegexOptions.IgnoreCase).Groups(1).Value
-            hs2s_Engine.Add("EncodingPage", s_EncodingPage)
+            hs2s_Engine.Add("EncodingUrl", Regex.Match(s_Engine, "<EncodingUrl>(.+?)</EncodingUrl>", RegexOptions.IgnoreCase).Groups(1).Value)
+            hs2s_Engine.Add("EncodingPage", Regex.Match(s_Engine, "<EncodingPage>(.+?)</EncodingPage>", RegexOptions.IgnoreCase).Groups(1).Value)
             hs2s_Engine.Add("UrlByPage", Regex.Match(s_Engine, "<UrlByPage>(.+?)</UrlByPage>", RegexOptions.IgnoreCase).Groups(1).Value)
             hs2s_Engine.Add("TotalPageFlag", Regex.Match(s_Engine, "<TotalPageFlag>(.+?)</TotalPageFlag>", RegexOptions.IgnoreCase).Groups(1).Value)
             hs2s_Engine.Add("Request", Regex.Match(s_Engine, "<Request>(.+?)</Request>", RegexOptions.IgnoreCase).Groups(1).Value)
@@ -195,8 +193,8 @@ Public Class LocEngine
    Public Function GetTotal(ByRef is_Html As String) As Long
       ' -1 means the total pattern did not match or held no digits.
       Dim l_Total As Long = -1
-      Dim RgxUrl As New Regex(s_RegexTotal, RegexOptions.IgnoreCase)
-      Dim RgxMatch As Match = RgxUrl.Match(is_Html)
+      Dim RgxTotal As New Regex(s_RegexTotal, RegexOptions.IgnoreCase)
+      Dim RgxMatch As Match = RgxTotal.Match(is_Html)
       If RgxMatch.Success Then
          Dim s_Total As String = RgxMatch.Groups(1).Value
          ' Separators are dropped, so "1,230" or "1.230" both give 1230.
