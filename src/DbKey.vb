@@ -39,7 +39,7 @@ Public Class DbKey
     OL_Key = New LocKey(is_Login, is_Password)
     OTb_Login.Text = OL_Key.GetLogin()
     OTb_Password.Text = OL_Key.GetPassword()
-    [Global].OL_Log.Log(" +++ ng Ihm Db Key from login '" & is_Login & "' and password 'XXXXX' done")
+    [Global].OL_Log.Log(" +++ building Ihm Db Key from login '" & is_Login & "' and password 'XXXXX' done")
   End Sub
 
   Private Sub OBt_Ok_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OBt_Ok.Click
