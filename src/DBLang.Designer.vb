@@ -36,7 +36,7 @@ Partial Public Class DbLang
     Me.OLb_Select.Name = "OLb_Select"
     Me.OLb_Select.Size = New System.Drawing.Size(136, 16)
     Me.OLb_Select.Location = New System.Drawing.Point(16, 8)
-    Me.OLb_Select.Font = New System.Drawing.Font("Tahoma", CType(8.25, Single), System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+    Me.OLb_Select.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
     Me.OLb_Select.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
     Me.OLb_Select.Text = "Select your language"
     Me.OLb_Select.Text = GetString(Me, "Lb.Select")
@@ -46,7 +46,7 @@ Partial Public Class DbLang
     Me.OCB_Select.Name = "OCB_Select"
     Me.OCB_Select.Size = New System.Drawing.Size(136, 21)
     Me.OCB_Select.Location = New System.Drawing.Point(16, 32)
-    Me.OCB_Select.Font = New System.Drawing.Font("Tahoma", CType(8.25, Single), System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+    Me.OCB_Select.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
 
     Try
       L_Files = Directory.GetFiles(D_Lang)
@@ -86,7 +86,7 @@ Partial Public Class DbLang
     Me.ClientSize = New System.Drawing.Size(168, 93)
     Me.MaximizeBox = False
     Me.MinimizeBox = False
-    Me.Font = New System.Drawing.Font("Tahoma", CType(8.25, Single), System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+    Me.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
     Me.Text = GetString(Me, "Title")
     Me.ControlBox = True
     Me.Controls.Add(Me.OLb_Select)
