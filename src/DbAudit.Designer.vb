@@ -147,7 +147,7 @@ Partial Class DbAudit
         Me.OLb_Query.Name = "OLb_Query"
         Me.OLb_Query.Font = New System.Drawing.Font("Tahoma", 8.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.OLb_Query.Location = New System.Drawing.Point(li_MarginLeft, li_MarginTop + li_LbDefaultUrlHeight + li_LbDefaultUrlMarginBottom)
-        Me.OLb_Query.Size = New System.Drawing.Size(li_LbDefaultUrlWidth, li_LbDefaultUrlHeight + 30)
+        Me.OLb_Query.Size = New System.Drawing.Size(li_LbDefaultUrlWidth, 2 * li_LbDefaultUrlHeight)
         Me.OLb_Query.TextAlign = System.Drawing.ContentAlignment.TopLeft
         Me.OLb_Query.Text = GetString(Me, "Lb.Query")
         Me.OTT_BubbleInfo.SetToolTip(Me.OLb_Query, GetString(Me, "BubbleInfo.Query"))
