@@ -51,7 +51,6 @@ Public Class LocLog
 
   Private F_Log As String
   Private O_SWLog As StreamWriter
-  Private O_STTrace As StackTrace
 
   Public Sub New(ByVal iF_Log As String)
 
@@ -69,8 +68,6 @@ Public Class LocLog
     Else
       O_SWLog = New StreamWriter(New FileStream(iF_Log, FileMode.OpenOrCreate, FileAccess.ReadWrite))
     End If
-
-    O_STTrace = New StackTrace(New StackFrame(True))
   End Sub
 
   Public Function GetLogFile() As String
