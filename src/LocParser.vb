@@ -1054,19 +1054,15 @@ MESSAGE_ERROR:
         '
         Dim i_ErrorCode As Integer
         Dim s_ErrorMessage As String
-        Dim sAsciiEncoding As System.Text.ASCIIEncoding
-        sAsciiEncoding = New System.Text.ASCIIEncoding
         '
         Dim s_HtmlContent As String
-        s_HtmlContent = sAsciiEncoding.GetString(iab_Response, 0, iab_Response.Length)
+        s_HtmlContent = System.Text.Encoding.ASCII.GetString(iab_Response, 0, iab_Response.Length)
         OL_Log.Log(" ... ===> HTML CONTENT <===")
         OL_Log.Log(" ... " & s_HtmlContent)
         OL_Log.Log(" ... ======================")
         '
         Dim MT_HttpOut As Match
-        Dim r_Regex As Regex
-        r_Regex = New Regex("___AuditId=(\d+)___", RegexOptions.IgnoreCase)
-        MT_HttpOut = r_Regex.Match(s_HtmlContent)
+        MT_HttpOut = Regex.Match(s_HtmlContent, "___AuditId=(\d+)___", RegexOptions.IgnoreCase)
         '
         If Not MT_HttpOut.Success Then
             i_ErrorCode = 31600
