@@ -6,8 +6,6 @@ Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 Imports System.Diagnostics
-Imports System.IO.StreamReader
-Imports System.IO.StreamWriter
 Public Class LocError
 
   Private b_ErrorFlag As Boolean = False
