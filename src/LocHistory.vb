@@ -5,7 +5,7 @@ Imports System.IO
 Imports System.Xml
 
 Public Class LocHistory
-    Private hs2b_DefaultUrl As New Hashtable()
+    Private hs2O_DefaultUrl As New Hashtable()
 
     Sub New()
     End Sub
@@ -46,12 +46,12 @@ Public Class LocHistory
                 ' into the default.
                 If XR_Xml.NodeType = XmlNodeType.EndElement AndAlso _
                    ( XR_Xml.Name = "Item" Or XR_Xml.Name = "DefaultUrl" ) Then
-                    If s_Url <> "" And Not hs2b_DefaultUrl.ContainsKey( s_Url ) _
+                    If s_Url <> "" And Not hs2O_DefaultUrl.ContainsKey( s_Url ) _
                     And i_MaxMatchPosition >= 20 And _
                     i_MaxMatchPosition <= 1000 Then
                         ' LocAudit copies the engine keys into its own table, so the Clear below
                         ' does not empty the stored audit.
-                        hs2b_DefaultUrl.Add( s_Url, _
+                        hs2O_DefaultUrl.Add( s_Url, _
                                              New LocAudit( s_Query, _
                                                            s_Url, _
                                                            i_MaxMatchPosition, _
@@ -76,7 +76,7 @@ Public Class LocHistory
                             ' An address already in the history leaves s_Url as it was, normally
                             ' "". The item is then skipped when it ends, so the first entry for
                             ' each address wins.
-                            If Not hs2b_DefaultUrl.ContainsKey( _
+                            If Not hs2O_DefaultUrl.ContainsKey( _
                                        XR_Xml.Value ) Then
                                 s_Url = XR_Xml.Value
                             End If
@@ -137,7 +137,7 @@ Public Class LocHistory
     End Sub
 
     Public Function GetHistoryHash() As Hashtable
-        Return hs2b_DefaultUrl
+        Return hs2O_DefaultUrl
     End Function
 
     Public Function History2Xml( _
@@ -158,7 +158,7 @@ Public Class LocHistory
 
             Dim DE_Audit As New DictionaryEntry()
             ' Writes the table of [Global].OL_History, not this instance's.
-            For Each DE_Audit in [Global].OL_History.hs2b_DefaultUrl
+            For Each DE_Audit in [Global].OL_History.hs2O_DefaultUrl
                 XW_Xml.WriteStartElement( "Item" )
                 XW_Xml.WriteElementString( "Keywords", _
                                             DE_Audit.Value.GetQuery() )
