@@ -86,11 +86,11 @@ Public Class DbAudit
         Dim iohsScannedEngine As Hashtable
         iohsScannedEngine = New Hashtable
         Dim iodeScannedEngine As New DictionaryEntry
-        For Each iodeScannedEngine In hs2DT_Engine
+        For Each iodeScannedEngine In hs2O_Engine
             ' The "EngineUpdate" entry never becomes a node.
             If CType(iodeScannedEngine.Key, String) <> "EngineUpdate" Then
                 ' Hashtable.Add throws ArgumentException if two engines return the same GetName.
-                iohsScannedEngine.Add(hs2DT_Engine.Item(iodeScannedEngine.Key).GetName, hs2DT_Engine.Item(iodeScannedEngine.Key).GetCountry)
+                iohsScannedEngine.Add(hs2O_Engine.Item(iodeScannedEngine.Key).GetName, hs2O_Engine.Item(iodeScannedEngine.Key).GetCountry)
             End If
         Next
 

@@ -117,7 +117,7 @@ Public Class [Global]
   '/// GLOBAL ENGINE HASH
   '//////////////////////////////////////////////////////////////
 
-  Public Shared hs2DT_Engine As New Hashtable
+  Public Shared hs2O_Engine As New Hashtable
 
 
   '//////////////////////////////////////////////////////////////
@@ -1052,7 +1052,7 @@ Public Class [Global]
     OL_Error.SetErrorFlag( False )
 
     ' Emptied before parsing, so after a failure the hash holds only the engines read before it.
-    hs2DT_Engine.Clear()
+    hs2O_Engine.Clear()
     OL_Log.Log( " ... clear old engine list" )
 
     xml = Nothing
@@ -1095,9 +1095,9 @@ Public Class [Global]
               ' must precede its Date. A repeated engine name keeps the first entry. An engine
               ' whose TLD has no entry in hs2O_Tld has no country and is left out; the rest of the
               ' list is still read.
-              If hs2DT_Engine.ContainsKey( is_EngineName ) = False And hs2O_Tld.ContainsKey( "." + is_Tld ) Then
+              If hs2O_Engine.ContainsKey( is_EngineName ) = False And hs2O_Tld.ContainsKey( "." + is_Tld ) Then
                 OL_EngineItem = New LocEngineItem( is_EngineName, is_Tld, xml.Value )
-                hs2DT_Engine.Add( is_EngineName, OL_EngineItem )
+                hs2O_Engine.Add( is_EngineName, OL_EngineItem )
 
                 OL_Log.Log( " ... add engine = " + is_EngineName + " from " & hs2O_Tld( "." + is_Tld ).GetIdent() & ", last update " & xml.Value )
               End If
@@ -1108,7 +1108,7 @@ Public Class [Global]
 
 
     Catch ex As System.Exception
-      ' A parse failure does not fail the step. Entries read so far stay in hs2DT_Engine,
+      ' A parse failure does not fail the step. Entries read so far stay in hs2O_Engine,
       ' b_EngineListBug is set, and the function still returns True.
       i_ErrorCode = 130500
       OL_Log.Log( " ... *** WARNING *** Exception : " + ex.ToString() )

@@ -721,7 +721,7 @@ lb_Error:
       ' OL_Audit's Hashtable while a For Each runs over it would make the enumerator throw
       ' InvalidOperationException.
       For Each OHE_Audit In OL_Audit.GetEngineHash()
-        If Not hs2DT_Engine.ContainsKey(OHE_Audit.Key) Then
+        If Not hs2O_Engine.ContainsKey(OHE_Audit.Key) Then
           OHT_Unavailable(OHE_Audit.Key) = True
           '''''''''''''''''''''''''
           ' LOG

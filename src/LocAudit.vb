@@ -21,7 +21,7 @@ Public Class LocAudit
     Private b_FlagOk As Boolean = True
 
     ''' <summary>
-    ''' Lists every engine in [Global].hs2DT_Engine as unselected, so the engine table holds a key
+    ''' Lists every engine in [Global].hs2O_Engine as unselected, so the engine table holds a key
     ''' for each one.
     ''' </summary>
     Sub New()
@@ -33,7 +33,7 @@ Public Class LocAudit
 
         Dim DE_Entry As DictionaryEntry = New DictionaryEntry()
 
-        For Each DE_Entry In [Global].hs2DT_Engine
+        For Each DE_Entry In [Global].hs2O_Engine
             If Not hs2b_Engine.ContainsKey( DE_Entry.Key ) Then
                 hs2b_Engine.Add( DE_Entry.Key, False )
             End If

@@ -29,9 +29,9 @@ Public Class LocMain
                 ' engine config file to download again if the engine list gives a newer date
                 '
                 Dim F_EngineConfig As String = GetEngineFile(hde_Engine.Key)
-                hs2DT_Engine("EngineUpdate") = Not IO.File.Exists(F_EngineConfig) OrElse hs2DT_Engine(hde_Engine.Key).GetLastUpdate() > IO.File.GetLastWriteTime(F_EngineConfig)
+                hs2O_Engine("EngineUpdate") = Not IO.File.Exists(F_EngineConfig) OrElse hs2O_Engine(hde_Engine.Key).GetLastUpdate() > IO.File.GetLastWriteTime(F_EngineConfig)
                 '
-                OL_Parser = New LocParser(hde_Engine.Key, hs2DT_Engine)
+                OL_Parser = New LocParser(hde_Engine.Key, hs2O_Engine)
                 aOL_Parser.Add(OL_Parser)
                 If Not OL_Parser.ThreadStart() Then
                     MbError(OL_Parser, "ThreadStart", hde_Engine.Key, OL_Parser.GetError(), OL_Log)

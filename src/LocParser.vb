@@ -36,7 +36,7 @@ Public Class LocParser
     Private O_TThread As System.Threading.Thread
     '
     '
-    Public Sub New(ByVal is_EngineName As String, ByVal ihs2DT_Engine As Collections.Hashtable)
+    Public Sub New(ByVal is_EngineName As String, ByVal ihs2O_Engine As Collections.Hashtable)
         [Global].OL_Log.Log("building parser ... ")
         '
         ' get audit information
@@ -87,7 +87,7 @@ Public Class LocParser
         F_LogError = D_Tmp & "/" & s_FileName & ".error"
         '
         '
-        b_FlagEngineBuild = ihs2DT_Engine.Item("EngineUpdate")
+        b_FlagEngineBuild = ihs2O_Engine.Item("EngineUpdate")
         '
         ' instance
         '

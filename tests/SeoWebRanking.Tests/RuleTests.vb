@@ -133,9 +133,9 @@ Public Class RuleTests
         "<Engine><Name>uk.new.co.uk.dat</Name><Date>2026-11-02</Date></Engine><Engine><Name>uk.new.co.uk.dat</Name><Date>2026-12-03</Date></Engine>" &
         "<Engine><Name>fr.seek.fr.dat</Name><Date>2026-12-01</Date></Engine></EngineList>"))
       Assert.True(EngineListControl())
-      Assert.Equal({"fr.seek.fr", "uk.new.co.uk"}, hs2DT_Engine.Keys.Cast(Of String).OrderBy(Function(s) s))
-      Assert.Equal("United Kingdom", hs2DT_Engine("uk.new.co.uk").GetCountry())
-      Assert.Equal(New DateTime(2026, 11, 2), hs2DT_Engine("uk.new.co.uk").GetLastUpdate())
+      Assert.Equal({"fr.seek.fr", "uk.new.co.uk"}, hs2O_Engine.Keys.Cast(Of String).OrderBy(Function(s) s))
+      Assert.Equal("United Kingdom", hs2O_Engine("uk.new.co.uk").GetCountry())
+      Assert.Equal(New DateTime(2026, 11, 2), hs2O_Engine("uk.new.co.uk").GetLastUpdate())
       Assert.Equal(7, i_Bomb)
       File.WriteAllText("stub/engine.dat", OL_Crypt.EncryptData("<EngineList><Bomb>-3</Bomb></EngineList>"))
       Assert.True(EngineListControl())

@@ -13,8 +13,8 @@ Public Class StartTests
     Assert.False(OL_Error.GetErrorFlag())
     Assert.Equal("SEO Web Ranking", O_Main.Text)
     Assert.Equal("fr", hs2s_Country2Tld("France"))
-    Assert.Equal({"fr.seek.fr", "fr.trouve.fr", "uk.lookup.uk", "uk.seek.uk"}, hs2DT_Engine.Keys.Cast(Of String).OrderBy(Function(s) s))
-    Assert.Equal("United Kingdom", hs2DT_Engine("uk.seek.uk").GetCountry())
+    Assert.Equal({"fr.seek.fr", "fr.trouve.fr", "uk.lookup.uk", "uk.seek.uk"}, hs2O_Engine.Keys.Cast(Of String).OrderBy(Function(s) s))
+    Assert.Equal("United Kingdom", hs2O_Engine("uk.seek.uk").GetCountry())
     AssertButtons(O_Main, "Key Lang Help About Close")
     Assert.Equal(GetIESubscriptionUrl(), Browser(O_Main).LocationURL)
     ' Laid out in pixels as designed, each button inside the window and apart from the others.
