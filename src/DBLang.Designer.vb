@@ -21,7 +21,7 @@ Partial Public Class DbLang
   <DebuggerStepThrough()> Private Sub InitializeComponent()
     Dim L_Files() As String
     Dim Ls_File As String
-    Dim Ls_IsoName As String
+    Dim Ls_LangName As String
 
     OL_Log.Log("Initializing Ihm Db Lang component ...")
     Me.OLb_Select = New System.Windows.Forms.Label
@@ -52,8 +52,8 @@ Partial Public Class DbLang
       L_Files = Directory.GetFiles(D_Lang)
       For Each Ls_File In L_Files
         If Regex.Match(Ls_File, "\.dat$").Success Then
-          Ls_IsoName = Regex.Replace(Ls_File, ".*?[\\/](.+)\.dat$", "$1")
-          Me.OCB_Select.Items.Add(Ls_IsoName)
+          Ls_LangName = Regex.Replace(Ls_File, ".*?[\\/](.+)\.dat$", "$1")
+          Me.OCB_Select.Items.Add(Ls_LangName)
         End If
       Next
 
