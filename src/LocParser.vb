@@ -658,7 +658,7 @@ MESSAGE_ERROR:
                 '
                 i_ErrorCode = 30800
                 OL_Log.Log(" ... *** WARNING *** Exception : " & ex.ToString)
-                GoTo DONT_DO_ANYTHING
+                GoTo ATTEMPT_FAILED
                 '
             End Try
             '
@@ -673,7 +673,7 @@ MESSAGE_ERROR:
                 '
             End If
             '
-DONT_DO_ANYTHING:
+ATTEMPT_FAILED:
             '
             If i_UploadErrorAttempt >= _UPLOAD_ERROR_MAX_ATTEMPT Then
                 GoTo MESSAGE_ERROR
@@ -730,7 +730,7 @@ MESSAGE_ERROR:
                 '
                 i_ErrorCode = 30900
                 OL_Log.Log(" ... *** WARNING *** Exception : " & ex.ToString)
-                GoTo DONT_DO_ANYTHING
+                GoTo ATTEMPT_FAILED
                 '
             End Try
             '
@@ -745,7 +745,7 @@ MESSAGE_ERROR:
                 '
             End If
             '
-DONT_DO_ANYTHING:
+ATTEMPT_FAILED:
             '
             If i_UploadErrorAttempt >= _UPLOAD_ERROR_MAX_ATTEMPT Then
                 GoTo MESSAGE_ERROR
@@ -824,7 +824,7 @@ MESSAGE_ERROR:
                 '
                 i_ErrorCode = 31010
                 OL_Log.Log(" ... *** WARNING *** Exception : " & ex.ToString)
-                GoTo DONT_DO_ANYTHING
+                GoTo ATTEMPT_FAILED
                 '
             End Try
             '
@@ -857,7 +857,7 @@ MESSAGE_ERROR:
                 '
             End If
             '
-DONT_DO_ANYTHING:
+ATTEMPT_FAILED:
             '
             If i_UploadErrorAttempt >= _UPLOAD_ERROR_MAX_ATTEMPT Then
                 GoTo MESSAGE_ERROR
@@ -1007,7 +1007,7 @@ MESSAGE_ERROR:
                 '
             Catch ex As System.Net.WebException When ex.Status = Net.WebExceptionStatus.Timeout
                 i_ErrorCode = 31300
-                GoTo CATCH_GOTO
+                GoTo ATTEMPT_FAILED
             Catch ex As System.Net.WebException When ex.Status = Net.WebExceptionStatus.ProtocolError
                 '
                 Dim i_HttpProtocolErrorCode As Integer
@@ -1017,20 +1017,20 @@ MESSAGE_ERROR:
                 ex.Response.Close()
                 OL_Log.Log(" ... http protocol error '" & i_HttpProtocolErrorCode & "' '" & s_HttpProtocolErrorDescription & "'")
                 i_ErrorCode = 31310
-                GoTo CATCH_GOTO
+                GoTo ATTEMPT_FAILED
                 '
             Catch ex As Net.WebException
                 '
                 OL_Log.Log(" ... *** WARNING *** Exception ; '" & ex.Message & "'")
                 i_ErrorCode = 31320
-                GoTo CATCH_GOTO
+                GoTo ATTEMPT_FAILED
                 '
             End Try
             '
             OL_Log.Log(" +++ chart querying by http get '" & is_Url & "' success")
             Return True
             '
-CATCH_GOTO:
+ATTEMPT_FAILED:
             '
             If i_Attempt >= 3 Then
                 GoTo MESSAGE_ERROR
