@@ -56,7 +56,7 @@ Partial Public Class IhmDbUpdate
 		Me.OLb_OldVersionVal.Name = "OLb_OldVersionVal"
 		Me.OLb_OldVersionVal.Size = New System.Drawing.Size(31, 14)
 		Me.OLb_OldVersionVal.TabIndex = 4
-		Me.OLb_OldVersionVal.Text = CStr(s_CurrentVersion)
+		Me.OLb_OldVersionVal.Text = CStr(s_Version)
 		'
 		'OLb_Seperator
 		'
@@ -77,7 +77,7 @@ Partial Public Class IhmDbUpdate
 		Me.OLb_NewVersionVal.Name = "OLb_NewVersionVal"
 		Me.OLb_NewVersionVal.Size = New System.Drawing.Size(28, 14)
 		Me.OLb_NewVersionVal.TabIndex = 5
-		Me.OLb_NewVersionVal.Text = CStr(s_Version)
+		Me.OLb_NewVersionVal.Text = CStr(s_CurrentVersion)
 		'
 		'OBt_Ok
 		'

@@ -42,6 +42,16 @@ Public Class StartTests
     End Try
   End Sub
 
+  ' The old version is the program's own (s_Version), the new one is the engine list's (s_CurrentVersion).
+  <Fact>
+  Public Sub UpdateDialogShowsTheOldVersionThenTheNewOne()
+    s_Version = 100
+    s_CurrentVersion = 200
+    Using O_Dialog As New IhmDbUpdate("A new version of the program is available")
+      Assert.Equal("100 => 200", Ctl(O_Dialog, "OLb_OldVersionVal").Text & " " & Ctl(O_Dialog, "OLb_Seperator").Text & " " & Ctl(O_Dialog, "OLb_NewVersionVal").Text)
+    End Using
+  End Sub
+
   <Fact>
   Public Sub HelpAndAboutShowTheirPages()
     Dim O_Main As IhmMain = NewMain()
